@@ -601,7 +601,7 @@ HandleError:
             FileGet(HeaderNum, ValueTemp)
             ' The first letter picks the scaling, case-insensitive. Anything other than C or L is
             ' scaled as a resistance.
-            Select Case UCase(Left(EQDataOut.Parts(i1), 1))
+            Select Case UCase(Strings.Left(EQDataOut.Parts(i1), 1))
                 Case "C"
                     EQDataOut.PartsConst(i1) = ScaledCValue(ValueTemp)
                 Case "L"
@@ -716,8 +716,8 @@ HandleError:
             Case Is = 10
                 ' Five digits each for length and width, in thousandths of a millimetre;
                 ' "0200001250" gives "2.0 x 1.25".
-                SizeLong = Val(Left(CaseSize, 5))
-                SizeWide = Val(Right(CaseSize, 5))
+                SizeLong = Val(Strings.Left(CaseSize, 5))
+                SizeWide = Val(Strings.Right(CaseSize, 5))
                 CaseSizeToSize = Format(SizeLong / 1000, "0.0##") & " x " & Format(SizeWide / 1000, "0.0##")
         End Select
     End Function
@@ -733,14 +733,14 @@ HandleError:
             Case True
                 If Val(Size) > 10 Then
                     SizeToCaseSize = Format(Val(Size) * 1000, "00000")
-                ElseIf Val(Size) >= Val(Right(Size, 4)) Then
+                ElseIf Val(Size) >= Val(Strings.Right(Size, 4)) Then
                     ' The larger side goes first. +0.01 keeps a product such as 15.9999 from
                     ' truncating to 15, and +0.51 rounds the smaller side's tenths. "1.6 x 0.8"
                     ' gives "01608" and "2.0 x 1.25" gives "02013". The second side must fit in
                     ' the last four characters.
-                    SizeToCaseSize = Format(Int(Val(Size) * 10 + 0.01) * 100 + Int(Val(Right(Size, 4)) * 10 + 0.51), "00000")
+                    SizeToCaseSize = Format(Int(Val(Size) * 10 + 0.01) * 100 + Int(Val(Strings.Right(Size, 4)) * 10 + 0.51), "00000")
                 Else
-                    SizeToCaseSize = Format(Int(Val(Right(Size, 4)) * 10 + 0.01) * 100 + Int(Val(Size) * 10 + 0.51), "00000")
+                    SizeToCaseSize = Format(Int(Val(Strings.Right(Size, 4)) * 10 + 0.01) * 100 + Int(Val(Size) * 10 + 0.51), "00000")
                 End If
         End Select
 

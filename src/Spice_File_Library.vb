@@ -137,7 +137,7 @@ Public Class Spice_File_Library
                 Dim NLen As Integer = Len(NN2(EQD.NumNode(0)))
                 For i = 1 To NLen
                     If Mid(NN2(EQD.NumNode(0)), i, 1) = "*" Then
-                        NN2(EQD.NumNode(0)) = Left(NN2(EQD.NumNode(0)), i - 1)
+                        NN2(EQD.NumNode(0)) = Strings.Left(NN2(EQD.NumNode(0)), i - 1)
                         If i = 1 Then
                             EQD.NumNode(0) -= 1
                         End If
@@ -220,7 +220,7 @@ Public Class Spice_File_Library
                 EQD.Parts(EQD.NumParts) = M_read_text_until_tabspace2(EQD.DataBlock, EQD.DataPointer)
 
                 '            //ノードの抽出
-                Select Case Left(EQD.Parts(EQD.NumParts), 1)
+                Select Case Strings.Left(EQD.Parts(EQD.NumParts), 1)
                     Case "R", "C", "L", "K"      '//2018.02.26 "C"を追加
 
                         M_tab_space_omit(EQD.DataBlock, EQD.DataPointer)
@@ -236,8 +236,8 @@ Public Class Spice_File_Library
                         End If
 
                         ' A K line must name two parts whose names begin with L.
-                        If Left(EQD.Parts(EQD.NumParts), 1) = "K" And _
-                            (Left(NN2(EQD.NumNode(0) + (EQD.NumParts - 1) * 2), 1) <> "L" Or Left(NN2(EQD.NumNode(0) + (EQD.NumParts - 1) * 2 + 1), 1) <> "L") Then
+                        If Strings.Left(EQD.Parts(EQD.NumParts), 1) = "K" And _
+                            (Strings.Left(NN2(EQD.NumNode(0) + (EQD.NumParts - 1) * 2), 1) <> "L" Or Strings.Left(NN2(EQD.NumNode(0) + (EQD.NumParts - 1) * 2 + 1), 1) <> "L") Then
                             EQD.Err = EQ_Syntax_Error
                             Return EQD
                         End If
@@ -245,7 +245,7 @@ Public Class Spice_File_Library
                         ' A K line coupling an inductor to itself counts as a duplicate part. Any
                         ' other part with both ends on one node counts as a duplicate node.
                         If NN2(EQD.NumNode(0) + (EQD.NumParts - 1) * 2) = NN2(EQD.NumNode(0) + (EQD.NumParts - 1) * 2 + 1) Then
-                            If Left(EQD.Parts(EQD.NumParts), 1) = "K" Then
+                            If Strings.Left(EQD.Parts(EQD.NumParts), 1) = "K" Then
                                 EQD.Err = EQ_Parts_OverLoad
                                 Return EQD
 
@@ -335,7 +335,7 @@ Public Class Spice_File_Library
                 ' A K row counts as used only if both names match existing parts. Any other node
                 ' must also appear on some other row, so a port with no part, or a dangling part
                 ' end, is rejected.
-                If i > 0 And Left(EQD.Parts(i), 1) = "K" Then
+                If i > 0 And Strings.Left(EQD.Parts(i), 1) = "K" Then
                     For k = 1 To EQD.NumParts - 1
                         If EQD.Node(i, j) = EQD.Parts(k) Then
                             Check = True
@@ -354,7 +354,7 @@ Public Class Spice_File_Library
                 End If
 
                 If Check = False Then
-                    If Left(EQD.Parts(i), 1) = "K" Then
+                    If Strings.Left(EQD.Parts(i), 1) = "K" Then
                         EQD.Err = EQ_Parts_Not_Used
                         Return EQD
                     Else
@@ -436,7 +436,7 @@ Public Class Spice_File_Library
         Dim i, j As Integer
 
         For i = 1 To EQDat.NumParts
-            If Left(EQDat.Parts(i), 1) <> "K" Then
+            If Strings.Left(EQDat.Parts(i), 1) <> "K" Then
                 NNum += 1
             End If
         Next
@@ -473,7 +473,7 @@ Public Class Spice_File_Library
             For i = 2 To EQDat.NumParts
                 Check = True
                 For j = 0 To NumStack - 1
-                    If i = KPac(j) Or Left(EQDat.Parts(i), 1) = "K" Then
+                    If i = KPac(j) Or Strings.Left(EQDat.Parts(i), 1) = "K" Then
                         Check = False
                     End If
                 Next j
@@ -490,7 +490,7 @@ Public Class Spice_File_Library
         For i = 0 To EQDat.NumNode2 - 1
             ' Entries beginning with L are skipped. They include the inductor names that K rows
             ' added to Node2.
-            If NPac(i) <> 1 And Left(EQDat.Node2(i), 1) <> "L" Then
+            If NPac(i) <> 1 And Strings.Left(EQDat.Node2(i), 1) <> "L" Then
 
                 NPoint += 1
 
@@ -510,7 +510,7 @@ Public Class Spice_File_Library
         KKpoint = 0
 
         For i = 0 To EQDat.NumParts - 1
-            If Left(EQDat.Parts(i + 1), 1) <> "K" Then
+            If Strings.Left(EQDat.Parts(i + 1), 1) <> "K" Then
                 PRow(i) = KKpoint
                 KKpoint += 1
             End If
@@ -521,7 +521,7 @@ Public Class Spice_File_Library
 
         For i = 0 To EQDat.NumNode2 - 1
 
-            If NPac(i) <> 1 And Left(EQDat.Node2(i), 1) <> "L" Then
+            If NPac(i) <> 1 And Strings.Left(EQDat.Node2(i), 1) <> "L" Then
                 NRow(i) = KKpoint
                 KKpoint += 1
             End If
@@ -534,9 +534,9 @@ Public Class Spice_File_Library
         Dim Tmp As Integer
 
         For i = 0 To EQDat.NumParts - 1
-            If Left(EQDat.Parts(i + 1), 1) <> "K" Then
+            If Strings.Left(EQDat.Parts(i + 1), 1) <> "K" Then
 
-                Select Case Left(EQDat.Parts(i + 1), 1)
+                Select Case Strings.Left(EQDat.Parts(i + 1), 1)
                     Case "C"
                         ' Val reads only the leading number, so a value of 1.5p gives 1.5 × 1e-12.
                         MulC = Val(EQDat.PartsConst(i + 1)) * UnitTransform(GetUnit(EQDat.PartsConst(i + 1)))
@@ -778,7 +778,7 @@ Public Class Spice_File_Library
             Tmp2 = True
 
             '        //入力語が計算済みだったら次の行へ
-            If Left(EQDat.Parts(i), 1) = "L" Then
+            If Strings.Left(EQDat.Parts(i), 1) = "L" Then
 
                 For j = 1 To NumMP
                     If EQDat.Parts(i) = TmpMPars(j) Then
@@ -832,7 +832,7 @@ Public Class Spice_File_Library
             End If
             '//普通部品(コンデンサ、コイル、抵抗）の挿入
 
-            If Left(EQDat.Parts(i), 1) = "R" Or Left(EQDat.Parts(i), 1) = "C" Or (Left(EQDat.Parts(i), 1) = "L" And Tmp2 = False) Then
+            If Strings.Left(EQDat.Parts(i), 1) = "R" Or Strings.Left(EQDat.Parts(i), 1) = "C" Or (Strings.Left(EQDat.Parts(i), 1) = "L" And Tmp2 = False) Then
 
                 TNNNNN += 1
                 ReDim Preserve TParts(TNNNNN)
@@ -845,7 +845,7 @@ Public Class Spice_File_Library
 
                 '            //Cplex S Matrix値
 
-                Select Case Left(EQDat.Parts(i), 1)
+                Select Case Strings.Left(EQDat.Parts(i), 1)
                     Case "R"
                         CP = Complex.Cplex(Val(EQDat.PartsConst(i)) * UnitTransform(GetUnit(EQDat.PartsConst(i))), 0)
                     Case "C"
@@ -1258,7 +1258,7 @@ Public Class Spice_File_Library
         For j = 1 To NumParts
 
             '//	K部品なら
-            If Left(Parts(j), 1) = "K" Then
+            If Strings.Left(Parts(j), 1) = "K" Then
 
                 '//		i部品につながっているかチェック
                 If Parts(i) = Node(j, 0) Or Parts(i) = Node(j, 1) Then

@@ -289,7 +289,7 @@ Public Class Touchstone_File_Library
                     If Val(line) = 0 Then 'check from the last item
                         For i = 0 To UBound(buff) 'extract non-empty cell
                             If buff(i) <> "" Then 'first non empty cell is a number
-                                If Right(buff(i), 1) <> "0" Then 'can read another line
+                                If Strings.Right(buff(i), 1) <> "0" Then 'can read another line
                                     Exit For
 
                                 Else
@@ -374,7 +374,7 @@ Public Class Touchstone_File_Library
                     If Val(line) = 0 Then 'check from the last item
                         For i = 0 To UBound(buff) 'extract non-empty cell
                             If buff(i) <> "" Then 'first non empty cell is a number
-                                If Right(buff(i), 1) <> "0" Then 'can read another line
+                                If Strings.Right(buff(i), 1) <> "0" Then 'can read another line
                                     Exit For
 
                                 Else
@@ -452,7 +452,7 @@ Public Class Touchstone_File_Library
                         For i = 0 To UBound(buff) 'extract non-empty cel
                             If buff(i) <> "" Then 'first non empty cell is a number
 
-                                If Right(buff(i), 1) <> "0" Then 'can read another line
+                                If Strings.Right(buff(i), 1) <> "0" Then 'can read another line
                                     Exit For
 
                                 Else
