@@ -31,4 +31,23 @@ Friend Module Program
         Next
     End Function
 
+    ''' <summary>Runs Act, answering each message box it shows; returns the messages' texts.</summary>
+    Function Answering(ByVal Act As Action) As List(Of String)
+        Dim Shown As New List(Of String)
+        Dim Dismiss As New Timer With {.Interval = 100}
+        AddHandler Dismiss.Tick, Sub()
+                                     For Each Box As Form In Application.OpenForms.Cast(Of Form).Where(Function(Fm) Fm.GetType().Name = "MessageBoxForm").ToArray()
+                                         Shown.Add(Box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Box))
+                                         Box.Close()
+                                     Next
+                                 End Sub
+        Dismiss.Start()
+        Try
+            Act()
+        Finally
+            Dismiss.Stop()
+        End Try
+        Return Shown
+    End Function
+
 End Module
