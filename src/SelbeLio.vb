@@ -151,11 +151,12 @@ Public Class SelbeLio
     Private Sub Graph_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Item1G.Paint, Item2G.Paint, Item3G.Paint, AttG.Paint
         e.Graphics.Clear(Color.White)
         ' L type has no position 1 part, and the attenuation graph is drawn only while its data
-        ' are valid (DoAttGraphJob enables its buttons then).
+        ' are valid: DoAttGraphJob enables its buttons then. While a dialog disables the window,
+        ' the buttons read as disabled too.
         If sender Is Item1G And Not LButton.Checked Then DrawGraphBox(e.Graphics, Item1G, Imp1Gp)
         If sender Is Item2G Then DrawGraphBox(e.Graphics, Item2G, Imp2Gp)
         If sender Is Item3G Then DrawGraphBox(e.Graphics, Item3G, Imp3Gp)
-        If sender Is AttG And AttGExpand.Enabled Then DrawGraphBox(e.Graphics, AttG, AttGp)
+        If sender Is AttG And (AttGExpand.Enabled Or Not Enabled) Then DrawGraphBox(e.Graphics, AttG, AttGp)
     End Sub
 
     '----グラフの拡大表示----

@@ -31,13 +31,17 @@ Friend Module Program
         Next
     End Function
 
-    ''' <summary>Runs Act, answering each message box it shows; returns the messages' texts.</summary>
+    ''' <summary>
+    ''' Runs Act, closing each window it opens over the main window; returns each one's message
+    ''' (a message box) or the texts of its controls.
+    ''' </summary>
     Function Answering(ByVal Act As Action) As List(Of String)
         Dim Shown As New List(Of String)
         Dim Dismiss As New Timer With {.Interval = 100}
         AddHandler Dismiss.Tick, Sub()
-                                     For Each Box As Form In Application.OpenForms.Cast(Of Form).Where(Function(Fm) Fm.GetType().Name = "MessageBoxForm").ToArray()
-                                         Shown.Add(Box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Box))
+                                     For Each Box As Form In Application.OpenForms.Cast(Of Form).Where(Function(Fm) Not TypeOf Fm Is SelbeLio.SelbeLio).ToArray()
+                                         Dim Text = Box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                         Shown.Add(If(Text Is Nothing, String.Join("|", Box.Controls.Cast(Of Control).Select(Function(c) c.Text)), Text.GetValue(Box)))
                                          Box.Close()
                                      Next
                                  End Sub

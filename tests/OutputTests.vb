@@ -1,0 +1,88 @@
+''' <summary>
+''' The output jobs. Where a sub writes through a SaveFileDialog, the test runs the same library
+''' calls on the same data that the sub hands them.
+''' </summary>
+Public Class OutputTests
+
+    Private Shared Function RowOf(ByVal Itemname As String) As Integer
+        Return Array.IndexOf(ILTable.Itemname, Itemname)
+    End Function
+
+    <Fact>
+    Public Sub ExpandShowsTheGraphWindow()
+        Dim F = StartProgram()
+        Assert.Equal("Close|Save|", Assert.Single(Answering(Sub() F.AttGExpand.PerformClick())))
+        Assert.Equal(4, gExpanded)
+    End Sub
+
+    <Fact>
+    Public Sub DescriptionShowsTheShownParts()
+        Dim F = StartProgram()
+        Dim Text As String = Assert.Single(Answering(Sub() F.DescButton.PerformClick()))
+        Assert.Contains("Itemname : " & F.Item1Name.Text, Text)
+        Assert.Contains("Itemname : " & F.Item3Name.Text, Text)
+        ' " , " and "&&" start new lines.
+        Assert.DoesNotContain("&&", Text)
+        Assert.Contains(vbCrLf & Space(4) & "Rated Voltage", Text.Replace(vbLf, vbCrLf).Replace(vbCr & vbCrLf, vbCrLf))
+    End Sub
+
+    <Fact>
+    Public Sub EachGraphDrawsIntoABitmap()
+        Dim F = StartProgram()
+        For Each Pair In {Tuple.Create(F.Item1G, Imp1Gp), Tuple.Create(F.Item3G, Imp3Gp), Tuple.Create(F.AttG, AttGp)}
+            Dim Bmp As New Bitmap(Pair.Item1.Width, Pair.Item1.Height)
+            Dim g As Graphics = Graphics.FromImage(Bmp)
+            g.Clear(Color.White)
+            GDraw_e.DrawGraphBox(g, Pair.Item1, Pair.Item2)
+            Assert.True(Enumerable.Range(0, Bmp.Width).Count(Function(x) Bmp.GetPixel(x, Bmp.Height \ 2).ToArgb() <> Color.White.ToArgb()) > 20)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub SparameterFileReadsBack()
+        Dim F = StartProgram()
+        Dim i As Integer = RowOf(F.Item1Name.Text)
+        ' As DoSparaSave sets it up.
+        Dim Spara As Touchstone_File_Library.TSData = DBModule.GetSparaData(ILTable, i, ThisProg_e.DBFile)
+        Spara.FreqType = "MHZ"
+        Spara.ParamType = "S"
+        Spara.DataFormat = "RI"
+        Spara.RefRes = 50.0
+        Spara.NumPorts = 2
+        Dim Out As String = Path.Combine(Path.GetTempPath(), ILTable.IDTable(i).SpFile)
+        Touchstone_File_Library.TS_WriteData(Spara, Out, "! " & ILTable.IDTable(i).SpFile & vbCrLf, "! Freq[MHz]", True, True)
+        Dim Back As Touchstone_File_Library.TSData = Touchstone_File_Library.TS_ReadData(Out)
+        Assert.Equal(Touchstone_File_Library.TS_No_Error, Back.Err)
+        Touchstone_File_Library.TS_ExtractDataArray(Back)
+        Assert.Equal(Spara.NumPoints, Back.NumPoints)
+        For n As Integer = 0 To Spara.NumPoints - 1
+            Assert.Equal(Spara.FreqArray(n), Back.FreqArray(n), 0.000001)
+            For Each Port As Integer() In {New Integer() {1, 1}, New Integer() {2, 1}, New Integer() {1, 2}, New Integer() {2, 2}}
+                Assert.Equal(Math_Function_Library.Complex.ImReal(Spara.DataArray(n, Port(0), Port(1))), Math_Function_Library.Complex.ImReal(Back.DataArray(n, Port(0), Port(1))), 0.000000001)
+                Assert.Equal(Math_Function_Library.Complex.Imaginary(Spara.DataArray(n, Port(0), Port(1))), Math_Function_Library.Complex.Imaginary(Back.DataArray(n, Port(0), Port(1))), 0.000000001)
+            Next
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub SpiceFileReadsBackAndPartsWithoutOneGetNone()
+        StartProgram()
+        Dim i As Integer = Array.FindIndex(ILTable.IDTable, Function(d) d.EqFlag)
+        ' As DoSpiceSave writes it.
+        Dim Spice As Spice_File_Library.EQData = DBModule.GetSpiceData(ILTable, i, ThisProg_e.DBFile)
+        Dim Cmt As String = "* " & ILTable.IDTable(i).EqFile & vbCrLf & ".SubCkt " & ILTable.IDTable(i).EqFile & " " & Spice.Node(0, 0) & " " & Spice.Node(0, 1) & vbCrLf & "****************************" & vbCrLf
+        For j As Integer = 1 To UBound(Spice.Parts)
+            Cmt += Spice.Parts(j) & " " & Spice.Node(j, 0) & " " & Spice.Node(j, 1) & " " & Spice.PartsConst(j) & vbCrLf
+        Next
+        Cmt += "****************************" & vbCrLf & ".ends " & ILTable.IDTable(i).EqFile & vbCrLf
+        Dim Out As String = Path.Combine(Path.GetTempPath(), ILTable.IDTable(i).EqFile & ".cir")
+        File.WriteAllText(Out, Cmt)
+        Dim Back As Spice_File_Library.EQData = Spice_File_Library.ReadSubCkt(Out)
+        Assert.Equal(0, CInt(Back.Err))
+        Assert.Equal(UBound(Spice.Parts), CInt(Back.NumParts))
+        Assert.Equal(Spice.Parts(1), Back.Parts(1))
+        ' The shipped database holds a capacitor without an equivalent circuit.
+        Assert.Contains(ILTable.IDTable.Where(Function(d, n) ILTable.ProdCode(n) = 1), Function(d) Not d.EqFlag)
+    End Sub
+
+End Class
