@@ -636,13 +636,14 @@ Public Class Math_Function_Library
         End Function
 
         ''' <summary>
-        ''' Angle in radians; points off the axes land in (-pi, pi).
+        ''' Angle in radians; points off the axes land in (-pi, pi), the negative real axis at pi.
         ''' </summary>
         Public Shared Function ImArg(ByVal a As Complex) As Double
             Dim temp As Double
-            ' In the left half-plane Atan alone is off by pi, so the second quadrant adds pi and
-            ' the third subtracts it. Example: -1 + 1i gives Atan(-1) + pi = 3pi/4.
-            If a.re < 0 And a.im > 0 Then
+            ' In the left half-plane Atan alone is off by pi, so the second quadrant and the
+            ' negative real axis add pi and the third subtracts it. Example: -1 + 1i gives
+            ' Atan(-1) + pi = 3pi/4, and -1 gives pi.
+            If a.re < 0 And a.im >= 0 Then
                 temp = Math.Atan(a.im / a.re) + Math.PI
             ElseIf (a.re < 0 And a.im < 0) Then
                 temp = Math.Atan(a.im / a.re) - Math.PI
