@@ -66,7 +66,7 @@ Public Class Spice_File_Library
 
         fileno = FreeFile()
         FileOpen(fileno, Filename, OpenMode.Binary)
-        EQD.DataSize = LOF(1)
+        EQD.DataSize = LOF(fileno)
         ReDim EQD.DataBlock(EQD.DataSize - 1)
         FileGet(fileno, EQD.DataBlock)
         FileClose(fileno)
@@ -502,6 +502,7 @@ Public Class Spice_File_Library
         ' voltage (NPoint). The extra last column holds the right-hand side. For example, 3 parts
         ' and 1 free node give a 4 by 5 matrix.
         Dim Z(NNum + NPoint - 1, NNum + NPoint) As Complex
+        ZeroFill(Z)
 
         '//	部品順番チェック
         Dim PRow(EQDat.NumParts - 1) As Integer
@@ -594,10 +595,11 @@ Public Class Spice_File_Library
                     End If
                 Next j
 
-                ' When the first node of a part is a marked node, the right-hand side gets 1,
-                ' which sets the drive level to 1+0j. A marked second node adds nothing.
+                ' Each row reads Z I - V(first node) + V(second node) = 0. Marked nodes are known:
+                ' port 1 (Node2(0)) is at 1+0j, the drive level, and every other one at 0, so
+                ' port 1 puts +1 or -1 on the right-hand side as it is the first or second node.
                 If (NPac(KPoint) = 1) Then
-                    Z(PRow(i), NNum + NPoint) = Complex.Cplex(1, 0)
+                    If KPoint = 0 Then Z(PRow(i), NNum + NPoint) = Complex.Cplex(1, 0)
 
                 Else
                     Z(PRow(i), NNum + NRow(KPoint)) = Complex.Cplex(-1, 0)
@@ -605,6 +607,8 @@ Public Class Spice_File_Library
 
                 If (NPac(NLine) <> 1) Then
                     Z(PRow(i), NNum + NRow(NLine)) = Complex.Cplex(1, 0)
+                ElseIf NLine = 0 Then
+                    Z(PRow(i), NNum + NPoint) = Complex.Cplex(-1, 0)
                 End If
 
             End If
@@ -612,9 +616,10 @@ Public Class Spice_File_Library
 
         '    //補間部品挿入 - 対消滅 Z={0,0} -> Z{1,1}
         For i = 0 To EQDat.NumNode2 - 1
-            If NPac(i) <> 1 Then
+            If NPac(i) <> 1 And Strings.Left(EQDat.Node2(i), 1) <> "L" Then
 
-                ' This is one current-balance row per free node. A part leaving the node adds -1
+                ' This is one current-balance row per free node, the inductor names of K rows
+                ' left out as above. A part leaving the node adds -1
                 ' and a part entering it adds +1.
                 For j = 0 To EQDat.NumParts - 1
 
@@ -870,7 +875,8 @@ Public Class Spice_File_Library
                 End With
             End If
 
-            If (NNN(TNNNNN) > NNNN) Then
+            ' Nothing is placed yet while the first parts are K lines.
+            If TNNNNN > 0 AndAlso NNN(TNNNNN) > NNNN Then
 
                 NNNN = NNN(TNNNNN)
 
@@ -905,6 +911,7 @@ Public Class Spice_File_Library
                 ReDim t.sSpara(j).S(2 * (MutualParts(MutualNo) - MutualParts(MutualNo - 1)), 2 * (MutualParts(MutualNo) - MutualParts(MutualNo - 1)))
 
                 ReDim ZZ(2 * (MutualParts(MutualNo) - MutualParts(MutualNo - 1)), 2 * (MutualParts(MutualNo) - MutualParts(MutualNo - 1)), 2 * (MutualParts(MutualNo) - MutualParts(MutualNo - 1)), 2 * (MutualParts(MutualNo) - MutualParts(MutualNo - 1)) + 1)
+                ZeroFill(ZZ)
                 '            //マトリックス行列の初期値代入
                 For k = 1 To MutualParts(MutualNo) - MutualParts(MutualNo - 1)
                     For m = 1 To MutualParts(MutualNo) - MutualParts(MutualNo - 1)
@@ -1212,7 +1219,7 @@ Public Class Spice_File_Library
     ''' This search links rows through shared node names only, so K couplings do not join groups. j
     ''' runs to NumParts because it is called after NumParts has been reduced to the part count.
     ''' </summary>
-    Private Shared Sub NodeCheck2(ByVal Node As String(,), ByVal NumNode As Integer(), ByVal Parts As String(), ByVal NumParts As Integer, ByVal PN_Stack As Integer(), ByVal Num_Stack As Integer)
+    Private Shared Sub NodeCheck2(ByVal Node As String(,), ByVal NumNode As Integer(), ByVal Parts As String(), ByVal NumParts As Integer, ByVal PN_Stack As Integer(), ByRef Num_Stack As Integer)
 
         Dim Num_StackSave As Integer = Num_Stack
         Dim Num_Seek As Boolean
@@ -1246,7 +1253,7 @@ Public Class Spice_File_Library
     ''' This collects into wParts every inductor name reachable from Parts(i) through K rows, and
     ''' repeats itself whenever the list grows. wParts(0) is not used.
     ''' </summary>
-    Private Shared Sub MutualCheck(ByVal i As Long, ByVal Node As String(,), ByVal NumNode As Integer(), ByVal Parts As String(), ByVal NumParts As Integer, ByVal wParts As String(), ByVal n_wParts As Long)
+    Private Shared Sub MutualCheck(ByVal i As Long, ByVal Node As String(,), ByVal NumNode As Integer(), ByVal Parts As String(), ByVal NumParts As Integer, ByRef wParts As String(), ByRef n_wParts As Long)
         '//////////////////////////////////////////////////////////////////////////////
         '//	相互結合部品の抽出
         '//	Parts[i]部品値の算出を試みる
@@ -1353,7 +1360,7 @@ Public Class Spice_File_Library
     ''' and whose S matrix is in S. Joined port pairs are dropped, the rest become the new uNode,
     ''' and j is appended to UsedParts before the next call.
     ''' </summary>
-    Private Shared Sub CalcSpara(ByVal T As SparaArray, ByVal S As Spara, ByVal uNode As String(),
+    Private Shared Sub CalcSpara(ByVal T As SparaArray, ByRef S As Spara, ByRef uNode As String(),
  ByVal uNumNode As Long, ByVal UsedParts As Long(), ByVal sNode As String(,), _
  ByVal sNumNode As Long(), ByVal sNumParts As Long)
 
@@ -1503,6 +1510,7 @@ Public Class Spice_File_Library
                 '		//uNline=0のZbox要素群
 
                 ReDim Zbox(uNumNode + sNumNode(j), 2, uNumNode + sNumNode(j), 3)
+                ZeroFill(Zbox)
                 For uNode1line = 1 To uNumNode
                     For uNode2line = 1 To uNumNode
 
@@ -1673,6 +1681,21 @@ Public Class Spice_File_Library
         CalcSpara(T, S, uNode, uNumNode, UsedParts, sNode, sNumNode, sNumParts)
 
 
+    End Sub
+    ''' <summary>
+    ''' Sets every entry of a Complex array of any rank to 0+0j: a new array of the class holds
+    ''' Nothing.
+    ''' </summary>
+    Private Shared Sub ZeroFill(ByVal A As Array)
+        Dim Idx(A.Rank - 1) As Integer
+        For n As Integer = 0 To A.Length - 1
+            Dim r As Integer = n
+            For d As Integer = A.Rank - 1 To 0 Step -1
+                Idx(d) = r Mod A.GetLength(d)
+                r \= A.GetLength(d)
+            Next
+            A.SetValue(Complex.Cplex(0, 0), Idx)
+        Next
     End Sub
     Private Shared Function GetUnit(ByVal Number As String) As String
 

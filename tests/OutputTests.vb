@@ -65,7 +65,7 @@ Public Class OutputTests
     End Sub
 
     <Fact>
-    Public Sub SpiceFileReadsBackAndPartsWithoutOneGetNone()
+    Public Sub SpiceFileReadsBackAsTheSamePart()
         StartProgram()
         Dim i As Integer = Array.FindIndex(ILTable.IDTable, Function(d) d.EqFlag)
         ' As DoSpiceSave writes it.
@@ -81,6 +81,14 @@ Public Class OutputTests
         Assert.Equal(0, CInt(Back.Err))
         Assert.Equal(UBound(Spice.Parts), CInt(Back.NumParts))
         Assert.Equal(Spice.Parts(1), Back.Parts(1))
+        ' The subcircuit is the same part as the S-parameters (frequency in Hz there, MHz here).
+        Dim Spara As Touchstone_File_Library.TSData = DBModule.GetSparaData(ILTable, i, ThisProg_e.DBFile)
+        For Each n As Integer In {10, 40, 70}
+            Dim Z As Math_Function_Library.Complex = ElectricCalc_Library.CalcZ_2P_Series(Spara.DataArray(n, 1, 1), 50.0)
+            Dim Zc As Math_Function_Library.Complex = Spice_File_Library.ZCalcSubckt(Back, Spara.FreqArray(n) * 1000000.0)
+            Assert.Equal(Math_Function_Library.Complex.ImAbs(Z), Math_Function_Library.Complex.ImAbs(Zc), Math_Function_Library.Complex.ImAbs(Z) * 0.0001)
+            Assert.Equal(Math_Function_Library.Complex.ImReal(Z), Math_Function_Library.Complex.ImReal(Zc), Math_Function_Library.Complex.ImAbs(Z) * 0.0001)
+        Next
         ' The shipped database holds a capacitor without an equivalent circuit.
         Assert.Contains(ILTable.IDTable.Where(Function(d, n) ILTable.ProdCode(n) = 1), Function(d) Not d.EqFlag)
     End Sub
