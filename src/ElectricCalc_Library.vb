@@ -322,7 +322,7 @@ Public Class ElectricCalc_Library
     ''' Needs a 2-port sweep with at least 2 points. It fits C, ESR and ESL from S11, treated as a
     ''' series element.
     ''' </summary>
-    Public Shared Sub FitToC_Eq_ESModel(ByVal TSDat As Touchstone_File_Library.TSData, ByVal Ceq As C_Eq_ESModel, _
+    Public Shared Sub FitToC_Eq_ESModel(ByVal TSDat As Touchstone_File_Library.TSData, ByRef Ceq As C_Eq_ESModel, _
                                  Optional ByVal CFlag As Boolean = False, Optional ByVal LFlag As Boolean = False)
         If TSDat.NumPorts <> 2 Or TSDat.NumPoints <= 1 Then
             Exit Sub
@@ -389,7 +389,8 @@ Public Class ElectricCalc_Library
             k = 0
             For n = i - 5 To i + 5
                 sum = sum + Cap(n)
-                If (Cap(n + 1) > Cap(n)) Then
+                ' Point j has no next point to rise to.
+                If (n < j AndAlso Cap(n + 1) > Cap(n)) Then
                     k = k + 1
                 Else
                     k = 0
@@ -508,7 +509,7 @@ Public Class ElectricCalc_Library
 
     End Sub
 
-    Public Shared Sub FitToL_Eq_EPModel(ByVal TSDat As Touchstone_File_Library.TSData, ByVal Leq As L_Eq_EPModel, _
+    Public Shared Sub FitToL_Eq_EPModel(ByVal TSDat As Touchstone_File_Library.TSData, ByRef Leq As L_Eq_EPModel, _
                                  Optional ByVal Rdc As Double = -1, Optional ByVal LFlag As Boolean = False, Optional ByVal CFlag As Boolean = False)
         If TSDat.NumPorts <> 2 Or TSDat.NumPoints <= 1 Then
             Exit Sub
@@ -588,7 +589,7 @@ Public Class ElectricCalc_Library
             k = 0
             For n = i - 5 To i + 5
                 sum = sum + Ldc(n)
-                If (Ldc(n + 1) > Ldc(n)) Then
+                If (n < j AndAlso Ldc(n + 1) > Ldc(n)) Then
                     k = k + 1
                 Else
                     k = 0
