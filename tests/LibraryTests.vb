@@ -102,4 +102,70 @@ Public Class LibraryTests
         Assert.Equal(0.0000000000001, L.EPC, 0.00000000000001)
     End Sub
 
+    <Fact>
+    Public Sub ComplexArithmeticAndFunctions()
+        Dim A As Cx = Cx.Cplex(1, 2), B As Cx = Cx.Cplex(3, -1)
+        Near(4, 1, A + B)
+        Near(-2, 3, A - B)
+        Near(5, 5, A * B)
+        Near(1, 2, (A * B) / B)
+        Near(3, 2, 2 + A)
+        Near(2, 4, A * 2)
+        Near(-1, -2, -A)
+        Near(1, -2, Cx.ImConj(A))
+        Assert.Equal(5.0, Cx.ImAbs(Cx.Cplex(3, 4)))
+        Assert.Equal(3 * Math.PI / 4, Cx.ImArg(Cx.Cplex(-1, 1)), 12)
+        Assert.Equal(-3 * Math.PI / 4, Cx.ImArg(Cx.Cplex(-1, -1)), 12)
+        ' The negative real axis.
+        Assert.Equal(Math.PI, Cx.ImArg(Cx.Cplex(-1, 0)), 12)
+        Near(0, 2, Cx.ImSqrt(Cx.Cplex(-4, 0)))
+        Near(0, Math.PI, Cx.ImLn(Cx.Cplex(-1, 0)))
+        Near(-1, 0, Cx.ImExp(Cx.Cplex(0, Math.PI)))
+        Near(0, Math_Function_Library.Sinh(1), Cx.ImSin(Cx.Cplex(0, 1)))
+        Near(Math_Function_Library.Cosh(1), 0, Cx.ImCos(Cx.Cplex(0, 1)))
+        Near(0, Math_Function_Library.Tanh(1), Cx.ImTan(Cx.Cplex(0, 1)))
+        Assert.True(Cx.Cplex(2, 0) = 2.0 And Cx.Cplex(2, 1) <> 2.0)
+    End Sub
+
+    <Fact>
+    Public Sub RealHelpers()
+        Assert.Equal(2.0, Math_Function_Library.Sec(Math.PI / 3), 12)
+        Assert.Equal(2.0, Math_Function_Library.Cosec(Math.PI / 6), 12)
+        Assert.Equal(1.0, Math_Function_Library.Cot(Math.PI / 4), 12)
+        Assert.Equal(Math.PI / 6, Math_Function_Library.Asin(0.5), 12)
+        Assert.Equal(Math.PI, Math_Function_Library.Acos(-1), 12)
+        Assert.Equal(0.0, Math_Function_Library.Acos(1), 12)
+        Assert.Equal((Math.E - 1 / Math.E) / 2, Math_Function_Library.Sinh(1), 12)
+        Assert.Equal(0.0, Math_Function_Library.Tanh(0))
+        Assert.Equal(3, Math_Function_Library.NumDigitsAfterDecimalCount(0.125))
+        Assert.Equal(0, Math_Function_Library.NumDigitsAfterDecimalCount(42))
+    End Sub
+
+    <Fact>
+    Public Sub SortsUpAndDown()
+        Dim Sorter As New SortCls
+        For Each Quick As Boolean In {True, False}
+            Dim Sort As Func(Of Object, Boolean, Boolean) = If(Quick, New Func(Of Object, Boolean, Boolean)(AddressOf Sorter.QuickSort), AddressOf Sorter.BubbleSort)
+            Dim N As Object() = {5, 2, 8, 5, 1}
+            Assert.True(Sort(N, True))
+            Assert.Equal(New Object() {1, 2, 5, 5, 8}, N)
+            Assert.True(Sort(N, False))
+            Assert.Equal(New Object() {8, 5, 5, 2, 1}, N)
+            Dim T As Object() = {"pear", "apple", "fig"}
+            Sort(T, True)
+            Assert.Equal(New Object() {"apple", "fig", "pear"}, T)
+            Sort(T, False)
+            Assert.Equal(New Object() {"pear", "fig", "apple"}, T)
+            ' As ReLoadBoxList sorts categories: row 0 the SortKey, row 1 the name.
+            Dim Cat(1, 2) As Object
+            Cat(0, 0) = 3 : Cat(1, 0) = "C"
+            Cat(0, 1) = 1 : Cat(1, 1) = "A"
+            Cat(0, 2) = 2 : Cat(1, 2) = "B"
+            Assert.True(Sort(Cat, True))
+            Assert.Equal(New Object() {"A", "B", "C"}, {Cat(1, 0), Cat(1, 1), Cat(1, 2)})
+            Assert.False(Sort(7, True))
+            Assert.False(Sort(New Object() {Nothing, 1}, True))
+        Next
+    End Sub
+
 End Class
