@@ -165,32 +165,14 @@ Public Class SelbeLio
         Graph_e.ShowDialog()
     End Sub
 
-    Private Sub Item1GSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Item1GSave.Click
-        SaveImage(Item1G, Imp1Gp)
+    Private Sub GSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Item1GSave.Click, Item2GSave.Click, Item3GSave.Click, AttGSave.Click
+        Dim i As Integer = Array.IndexOf({Item1GSave, Item2GSave, Item3GSave, AttGSave}, sender)
+        SaveImage({Item1G, Item2G, Item3G, AttG}(i), {Imp1Gp, Imp2Gp, Imp3Gp, AttGp}(i))
     End Sub
 
-    Private Sub Item2GSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Item2GSave.Click
-        SaveImage(Item2G, Imp2Gp)
-    End Sub
-
-    Private Sub Item3GSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Item3GSave.Click
-        SaveImage(Item3G, Imp3Gp)
-    End Sub
-
-    Private Sub AttGSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AttGSave.Click
-        SaveImage(AttG, AttGp)
-    End Sub
-
-    Private Sub Item1GExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Item1GExport.Click
-        SaveImpData(Imp1Gp, Item1Name.Text)
-    End Sub
-
-    Private Sub Item2GExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Item2GExport.Click
-        SaveImpData(Imp2Gp, Item2Name.Text)
-    End Sub
-
-    Private Sub Item3GExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Item3GExport.Click
-        SaveImpData(Imp3Gp, Item3Name.Text)
+    Private Sub GExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Item1GExport.Click, Item2GExport.Click, Item3GExport.Click
+        Dim i As Integer = Array.IndexOf({Item1GExport, Item2GExport, Item3GExport}, sender)
+        SaveImpData({Imp1Gp, Imp2Gp, Imp3Gp}(i), {Item1Name, Item2Name, Item3Name}(i).Text)
     End Sub
 
     Private Sub AttGExport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AttGExport.Click
