@@ -132,7 +132,12 @@ Public Class MakeDB
                               ByVal Classes() As String, ByVal ClsSortKey() As Byte, ByVal Items() As Part)
         Dim OldDB As Boolean = Val(sDBVersion) < 1.02
         Dim SV As Integer = IIf(sDBVersion = "", 0, 2)
-        Dim HeaderSize As Short = 5 + Len("2026/12/15") + Len("1.0.0") + Len("SelbeLio") + IIf(sDBVersion = "", 0, 1 + Len(sDBVersion))
+        ' sDate, sVersion, sPerson and, where there is one, sDBVersion, each a length byte and text.
+        Dim Header As String() = {"2026/12/15", "1.0.0", "SelbeLio", sDBVersion}
+        Dim HeaderSize As Short = 2
+        For Each h As String In Header
+            If h <> "" Then HeaderSize += 1 + Len(h)
+        Next
         Dim ListSize As Integer = 4
         Dim i, j As Integer
         For Each P As Part In Items
@@ -144,7 +149,7 @@ Public Class MakeDB
         Dim fn As Integer = FreeFile()
         FileOpen(fn, Filename, OpenMode.Binary)
         FilePut(fn, HeaderSize)
-        For Each s As String In {"2026/12/15", "1.0.0", "SelbeLio", sDBVersion}
+        For Each s As String In Header
             If s <> "" Then
                 FilePut(fn, CByte(Len(s)))
                 FilePut(fn, s)
