@@ -189,6 +189,7 @@ Partial Class SelbeLio
         Me.ECharLabel.Font = New System.Drawing.Font("Arial", 9.0!)
         Me.ECharLabel.Location = New System.Drawing.Point(15, 246)
         Me.ECharLabel.Name = "ECharLabel"
+        Me.ECharLabel.Padding = New System.Windows.Forms.Padding(3, 0, 3, 0)
         Me.ECharLabel.TabIndex = 10
         Me.ECharLabel.Text = "Inductance"
         '
@@ -251,6 +252,7 @@ Partial Class SelbeLio
         Me.Item1Label.Font = New System.Drawing.Font("Arial", 9.0!)
         Me.Item1Label.Location = New System.Drawing.Point(262, 109)
         Me.Item1Label.Name = "Item1Label"
+        Me.Item1Label.Padding = New System.Windows.Forms.Padding(3, 0, 3, 0)
         Me.Item1Label.TabIndex = 17
         Me.Item1Label.Text = "L1"
         '
@@ -260,6 +262,7 @@ Partial Class SelbeLio
         Me.Item2Label.Font = New System.Drawing.Font("Arial", 9.0!)
         Me.Item2Label.Location = New System.Drawing.Point(509, 109)
         Me.Item2Label.Name = "Item2Label"
+        Me.Item2Label.Padding = New System.Windows.Forms.Padding(3, 0, 3, 0)
         Me.Item2Label.TabIndex = 18
         Me.Item2Label.Text = "L2"
         '
@@ -269,6 +272,7 @@ Partial Class SelbeLio
         Me.Item3Label.Font = New System.Drawing.Font("Arial", 9.0!)
         Me.Item3Label.Location = New System.Drawing.Point(394, 201)
         Me.Item3Label.Name = "Item3Label"
+        Me.Item3Label.Padding = New System.Windows.Forms.Padding(3, 0, 3, 0)
         Me.Item3Label.TabIndex = 19
         Me.Item3Label.Text = "C"
         '
@@ -278,6 +282,7 @@ Partial Class SelbeLio
         Me.Item1Name.Font = New System.Drawing.Font("Arial", 9.0!)
         Me.Item1Name.Location = New System.Drawing.Point(258, 168)
         Me.Item1Name.Name = "Item1Name"
+        Me.Item1Name.Padding = New System.Windows.Forms.Padding(3, 0, 3, 0)
         Me.Item1Name.TabIndex = 20
         Me.Item1Name.Text = "XX9999XX999"
         '
@@ -287,6 +292,7 @@ Partial Class SelbeLio
         Me.Item2Name.Font = New System.Drawing.Font("Arial", 9.0!)
         Me.Item2Name.Location = New System.Drawing.Point(506, 168)
         Me.Item2Name.Name = "Item2Name"
+        Me.Item2Name.Padding = New System.Windows.Forms.Padding(3, 0, 3, 0)
         Me.Item2Name.TabIndex = 21
         Me.Item2Name.Text = "XX9999XX999"
         '
@@ -296,6 +302,7 @@ Partial Class SelbeLio
         Me.Item3Name.Font = New System.Drawing.Font("Arial", 9.0!)
         Me.Item3Name.Location = New System.Drawing.Point(382, 247)
         Me.Item3Name.Name = "Item3Name"
+        Me.Item3Name.Padding = New System.Windows.Forms.Padding(3, 0, 3, 0)
         Me.Item3Name.TabIndex = 22
         Me.Item3Name.Text = "XX9999XX999"
         '
@@ -432,6 +439,7 @@ Partial Class SelbeLio
         Me.Item1GLabel.Font = New System.Drawing.Font("Arial", 9.0!)
         Me.Item1GLabel.Location = New System.Drawing.Point(15, 340)
         Me.Item1GLabel.Name = "Item1GLabel"
+        Me.Item1GLabel.Padding = New System.Windows.Forms.Padding(3, 0, 3, 0)
         Me.Item1GLabel.TabIndex = 36
         Me.Item1GLabel.Text = "L1 Impedance"
         '
@@ -483,6 +491,7 @@ Partial Class SelbeLio
         Me.Item2GLabel.Font = New System.Drawing.Font("Arial", 9.0!)
         Me.Item2GLabel.Location = New System.Drawing.Point(260, 340)
         Me.Item2GLabel.Name = "Item2GLabel"
+        Me.Item2GLabel.Padding = New System.Windows.Forms.Padding(3, 0, 3, 0)
         Me.Item2GLabel.TabIndex = 41
         Me.Item2GLabel.Text = "L2 Impedance"
         '
@@ -534,6 +543,7 @@ Partial Class SelbeLio
         Me.Item3GLabel.Font = New System.Drawing.Font("Arial", 9.0!)
         Me.Item3GLabel.Location = New System.Drawing.Point(505, 340)
         Me.Item3GLabel.Name = "Item3GLabel"
+        Me.Item3GLabel.Padding = New System.Windows.Forms.Padding(3, 0, 3, 0)
         Me.Item3GLabel.TabIndex = 46
         Me.Item3GLabel.Text = "C Impedance"
         '

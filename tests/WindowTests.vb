@@ -116,4 +116,20 @@ Public Class WindowTests
         Assert.Equal(0, AttGp.Labelmode)
     End Sub
 
+    <Fact>
+    Public Sub LabelsStayInPlaceThroughChanges()
+        Dim F = StartProgram()
+        Dim Start = {F.Item1GLabel.Left, F.ECharLabel.Left, F.Item1Name.Left}
+        Dim First As Integer = F.ItemBox.Items.IndexOf(F.ItemBox.Text)
+        For Each Turn As Integer In {1, 2}
+            F.PIButton.Checked = True
+            F.TButton.Checked = True
+            F.ItemBox.SelectedIndex = Turn + 1
+            F.ItemBox.SelectedIndex = First
+        Next
+        Assert.Equal({Start(0), Start(1)}, {F.Item1GLabel.Left, F.ECharLabel.Left})
+        ' ChangeLabelText rounds the half pixel of an odd width change: one pixel either way.
+        Assert.InRange(F.Item1Name.Left, Start(2) - 1, Start(2) + 1)
+    End Sub
+
 End Class
