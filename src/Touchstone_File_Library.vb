@@ -174,11 +174,11 @@ Public Class Touchstone_File_Library
         'read freq array for 2 port file
         If NumCol = 9 Then
             ' The loop keeps going while i is below 9 and ends once a line of 9 numbers, the next
-            ' point, is found.
+            ' point, is found, or at the end of the data.
             i = 1
 
             'read each line
-            While i < 9 And TSDat.DataSize > TSDat.DataPointer - 1
+            While i < 9 And TSDat.DataSize > TSDat.DataPointer
                 'get next line head
                 While Cursor = 1
                     Cursor = M_not_numericalcode_omit2("!", TSDat.DataBlock, TSDat.DataPointer)
@@ -211,18 +211,16 @@ Public Class Touchstone_File_Library
                 End If
 
                 'check number of number on the freq line & add or finish
-                If i = 9 Then 'next freq line reached
-                    ' A first line of 9 numbers fits both a two-port point and the first line of a
-                    ' four-port point. Following lines are therefore added until the next 9-number
-                    ' line. Example: 9+8+8+8 = 33 numbers gives Sqrt(16) = 4 ports, while 9 alone
-                    ' gives 2.
-                    TSDat.NumPorts = CShort(Math.Sqrt((NumCol - 1) / 2))
-
-                Else 'add numbers of this line
+                If i <> 9 Then 'add numbers of this line
                     NumCol = NumCol + i
 
                 End If
             End While
+            ' A first line of 9 numbers fits both a two-port point and the first line of a
+            ' four-port point. Following lines are therefore added until the next 9-number
+            ' line or the end of the data. Example: 9+8+8+8 = 33 numbers gives Sqrt(16) = 4
+            ' ports, while 9 alone gives 2.
+            TSDat.NumPorts = CShort(Math.Sqrt((NumCol - 1) / 2))
 
         Else
             ' Other port counts keep each row on one line. 7 numbers (frequency plus 3 pairs)

@@ -120,4 +120,18 @@ Public Class TouchstoneTests
         Assert.Equal(Cx.ImReal(D.DataArray(2, 1, 2)), Cx.ImReal(New TS().TS_ClipSpara(D, 5.0, 1, 2)))
     End Sub
 
+    <Fact>
+    Public Sub OnePointTwoPortFileReads()
+        Dim F As String = Path.Combine(Path.GetTempPath(), "One.s2p")
+        File.WriteAllText(F, "# MHZ S RI R 50" & vbLf & "100 0.5 -0.1 0.8 0.2 0.05 -0.01 -0.4 0.3" & vbLf)
+        Dim D As TS.TSData = TS.TS_ReadData(F)
+        Assert.Equal(TS.TS_No_Error, D.Err)
+        Assert.Equal(2S, D.NumPorts)
+        TS.TS_ExtractDataArray(D)
+        Assert.Equal(1S, D.NumPoints)
+        Assert.Equal({100.0}, D.FreqArray)
+        Assert.Equal(0.8, Cx.ImReal(D.DataArray(0, 2, 1)), 0.000000001)
+        Assert.Equal(0.2, Cx.Imaginary(D.DataArray(0, 2, 1)), 0.000000001)
+    End Sub
+
 End Class
