@@ -231,13 +231,13 @@ Public Class Memory_Access_Library
                 k = False
             End If
         End While
-        If DataPointer > UBound(DataBlock) Then
-            DataPointer = UBound(DataBlock)
-        End If
         If checkstr = seekstr Then
             DataPointer -= Len(seekstr)
             M_string_seek_in_line = True
         Else
+            If DataPointer > UBound(DataBlock) Then
+                DataPointer = UBound(DataBlock)
+            End If
             M_next_line(DataBlock, DataPointer)
             M_string_seek_in_line = False
         End If
@@ -276,13 +276,13 @@ Public Class Memory_Access_Library
                 k = False
             End If
         End While
-        If DataPointer > UBound(DataBlock) Then
-            DataPointer = UBound(DataBlock)
-        End If
         If checkstr = seekstr Then
             DataPointer -= Len(seekstr)
             M_string_seek_in_line2 = True
         Else
+            If DataPointer > UBound(DataBlock) Then
+                DataPointer = UBound(DataBlock)
+            End If
             M_next_line(DataBlock, DataPointer)
             M_string_seek_in_line2 = False
         End If

@@ -168,4 +168,18 @@ Public Class LibraryTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub SeekInLineFindsAMatchOnTheLastByte()
+        Dim Pointer As Long = 0
+        Assert.True(Memory_Access_Library.M_string_seek_in_line("abc", System.Text.Encoding.ASCII.GetBytes("xxabc"), Pointer))
+        Assert.Equal(2L, Pointer)
+        Pointer = 0
+        Assert.True(Memory_Access_Library.M_string_seek_in_line("abc", System.Text.Encoding.ASCII.GetBytes("abc"), Pointer))
+        Assert.Equal(0L, Pointer)
+        ' From the start of the second line, as ReadSubCkt seeks line by line.
+        Pointer = 9
+        Assert.True(Memory_Access_Library.M_string_seek_in_line2(".ends", System.Text.Encoding.ASCII.GetBytes("R1 1 2 5" & vbLf & ".ENDS"), Pointer))
+        Assert.Equal(9L, Pointer)
+    End Sub
+
 End Class
