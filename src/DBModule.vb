@@ -52,7 +52,7 @@ Public Class DBModule
     Public Const SizeOfHeaderInfoItemSize As Byte = 1
     Public Const NumberOfHeaderInfoItems As Byte = 3
 
-    Public Shared Sub CalcHeaderSize(ByVal HInfo As DBModule.HeaderInfo)
+    Public Shared Sub CalcHeaderSize(ByRef HInfo As DBModule.HeaderInfo)
         With HInfo
             ' 5 is the 2-byte Size field plus three 1-byte length fields. The DB version block is
             ' not counted.

@@ -130,4 +130,11 @@ Public Class DBModuleTests
         Assert.Equal(CByte(0), DBModule.GetClsCode(C, "None"))
     End Sub
 
+    <Fact>
+    Public Sub CalcHeaderSizeFillsTheCallersHeader()
+        H.sDate = "2026/12/15" : H.sVersion = "1.0.0" : H.sPerson = "me"
+        DBModule.CalcHeaderSize(H)
+        Assert.Equal({22, 10, 5, 2}, {CInt(H.Size), H.SizeOfsDate, H.SizeOfsVersion, H.SizeOfsPerson})
+    End Sub
+
 End Class
