@@ -341,10 +341,10 @@ Public Class ThisProg_e
     ''----
     Public Shared Sub SaveSparameter()
         ' ItemStatus True selects the inductor/ferrite bead title and symbol. Positions 1 and 2
-        ' are inductors in T type; position 3 is the inductor in PI type.
+        ' are inductors in T type, position 2 in L type; position 3 is the inductor in PI type.
         With SelbeLio
             If Not .LButton.Checked Then DoSparaSave(.Item1Name.Text, .TButton.Checked)
-            DoSparaSave(.Item2Name.Text, .TButton.Checked)
+            DoSparaSave(.Item2Name.Text, Not .PIButton.Checked)
             DoSparaSave(.Item3Name.Text, .PIButton.Checked)
         End With
     End Sub
@@ -408,7 +408,7 @@ Public Class ThisProg_e
     Public Shared Sub SaveSpice()
         With SelbeLio
             If Not .LButton.Checked Then DoSpiceSave(.Item1Name.Text, .TButton.Checked)
-            DoSpiceSave(.Item2Name.Text, .TButton.Checked)
+            DoSpiceSave(.Item2Name.Text, Not .PIButton.Checked)
             DoSpiceSave(.Item3Name.Text, .PIButton.Checked)
         End With
     End Sub

@@ -11,7 +11,7 @@ Public Class OutputTests
     <Fact>
     Public Sub ExpandShowsTheGraphWindow()
         Dim F = StartProgram()
-        Assert.Equal("Close|Save|", Assert.Single(Answering(Sub() F.AttGExpand.PerformClick())))
+        Assert.Equal("BELNERIA GALMERIX Filter Simulator|Close|Save|", Assert.Single(Answering(Sub() F.AttGExpand.PerformClick())))
         Assert.Equal(4, gExpanded)
     End Sub
 
@@ -51,6 +51,10 @@ Public Class OutputTests
         Spara.NumPorts = 2
         Dim Out As String = Path.Combine(Path.GetTempPath(), ILTable.IDTable(i).SpFile)
         Touchstone_File_Library.TS_WriteData(Spara, Out, "! " & ILTable.IDTable(i).SpFile & vbCrLf, "! Freq[MHz]", True, True)
+        ' L type saves its inductor, then its capacitor.
+        F.LButton.Checked = True
+        Dim Shown = Answering(Sub() F.SparaButton.PerformClick())
+        Assert.Equal({"Save Inductor/FerriteBeads Sparameter Data", "Save Capacitor Sparameter Data"}, Shown.Select(Function(s) s.Split("|"c)(0)))
         Dim Back As Touchstone_File_Library.TSData = Touchstone_File_Library.TS_ReadData(Out)
         Assert.Equal(Touchstone_File_Library.TS_No_Error, Back.Err)
         Touchstone_File_Library.TS_ExtractDataArray(Back)
@@ -66,7 +70,11 @@ Public Class OutputTests
 
     <Fact>
     Public Sub SpiceFileReadsBackAsTheSamePart()
-        StartProgram()
+        Dim F = StartProgram()
+        ' L type saves its inductor, then its capacitor.
+        F.LButton.Checked = True
+        Dim Shown = Answering(Sub() F.SpiceButton.PerformClick())
+        Assert.Equal({"Save Inductor/FerriteBeads Spice Model Data", "Save Capacitor Spice Model Data"}, Shown.Select(Function(s) s.Split("|"c)(0)))
         Dim i As Integer = Array.FindIndex(ILTable.IDTable, Function(d) d.EqFlag)
         ' As DoSpiceSave writes it.
         Dim Spice As Spice_File_Library.EQData = DBModule.GetSpiceData(ILTable, i, ThisProg_e.DBFile)

@@ -33,7 +33,7 @@ Friend Module Program
 
     ''' <summary>
     ''' Runs Act, closing each window it opens over the main window; returns each one's message
-    ''' (a message box) or the texts of its controls.
+    ''' (a message box) or its title and the texts of its controls.
     ''' </summary>
     Function Answering(ByVal Act As Action) As List(Of String)
         Dim Shown As New List(Of String)
@@ -41,7 +41,7 @@ Friend Module Program
         AddHandler Dismiss.Tick, Sub()
                                      For Each Box As Form In Application.OpenForms.Cast(Of Form).Where(Function(Fm) Not TypeOf Fm Is SelbeLio.SelbeLio).ToArray()
                                          Dim Text = Box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                                         Shown.Add(If(Text Is Nothing, String.Join("|", Box.Controls.Cast(Of Control).Select(Function(c) c.Text)), Text.GetValue(Box)))
+                                         Shown.Add(If(Text Is Nothing, String.Join("|", {Box.Text}.Concat(Box.Controls.Cast(Of Control).Select(Function(c) c.Text))), Text.GetValue(Box)))
                                          Box.Close()
                                      Next
                                  End Sub
