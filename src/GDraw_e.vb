@@ -226,7 +226,7 @@ Public Class GDraw_e
 					End If
 					If (x1 >= Gp.spLeft And x1 <= Gp.spLeft + gW) Then
 						If y1 < Gp.spTop Then g.DrawLine(Gp.Dat(m).gColor, x1, Gp.spTop + gH, x1, Gp.spTop)
-						If Gp.spTop + gH > y1 Then g.DrawLine(Gp.Dat(m).gColor, x1, Gp.spTop + gH, x1, y1)
+						If y1 >= Gp.spTop And Gp.spTop + gH > y1 Then g.DrawLine(Gp.Dat(m).gColor, x1, Gp.spTop + gH, x1, y1)
 					End If
 				Next
 			End If

@@ -36,6 +36,14 @@ Public Class OutputTests
             GDraw_e.DrawGraphBox(g, Pair.Item1, Pair.Item2)
             Assert.True(Enumerable.Range(0, Bmp.Width).Count(Function(x) Bmp.GetPixel(x, Bmp.Height \ 2).ToArgb() <> Color.White.ToArgb()) > 20)
         Next
+        ' A bar above the y range ends at the frame's top, clear of the title.
+        Dim Bar As New GDraw_e.GraphParameters With {.spLeft = 45, .spTop = 40, .spBottom = 50, .gTitle = "", .xTitle = "", .yTitle = "", .xMin = 0, .xMax = 10, .xDiv = 5, .yMin = 0, .yMax = 10, .yDiv = 5}
+        Bar.Dat = {New GDraw_e.GraphParameters.DispData With {.x = {5.0}, .y = {20.0}, .gColor = Pens.Blue}}
+        Dim BarBmp As New Bitmap(F.AttG.Width, F.AttG.Height)
+        GDraw_e.DrawGraphBox(Graphics.FromImage(BarBmp), F.AttG, Bar)
+        Dim BarX As Integer = 45 + (F.AttG.Width - 65) \ 2
+        Assert.Equal(Color.Blue.ToArgb(), BarBmp.GetPixel(BarX, 41).ToArgb())
+        Assert.DoesNotContain(Color.Blue.ToArgb(), Enumerable.Range(0, 40).Select(Function(y) BarBmp.GetPixel(BarX, y).ToArgb()))
     End Sub
 
     <Fact>
