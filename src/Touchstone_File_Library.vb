@@ -899,9 +899,8 @@ Public Class Touchstone_File_Library
 
                 Else
                     ' Right-aligns the frequency: 4 spaces for 1 to 9.99 and 2 for 100.
-                    ' Frequencies of 100000 or more in the current unit give a negative count,
-                    ' which Space rejects.
-                    sw.Write(Space(4 - Int(Math.Log10(TSDat.FreqArray(i)))) & Format(TSDat.FreqArray(i), "####0.000000"))
+                    ' Frequencies of 100000 or more in the current unit get none.
+                    sw.Write(Space(Math.Max(0, 4 - Int(Math.Log10(TSDat.FreqArray(i))))) & Format(TSDat.FreqArray(i), "####0.000000"))
 
                 End If
                 For k = 1 To TSDat.NumPorts

@@ -47,6 +47,10 @@ Public Class TouchstoneTests
         For Each AdjustDecimal As Boolean In {False, True}
             RoundTrip(Made(2), AdjustDecimal)
         Next
+        ' Frequencies of 100000 and more in the file's unit.
+        Dim D As TS.TSData = Made(2, "HZ")
+        D.FreqArray = {1000000.0, 2000000.0, 4000000.0}
+        RoundTrip(D, True)
     End Sub
 
     <Fact>
