@@ -6,7 +6,8 @@
 Public Class SortCls
 
     ''' <summary>
-    ''' Lowest VarType code accepted as numeric; vbDouble is the highest.
+    ''' Lowest VarType code accepted as numeric; vbDouble is the highest, and vbLong, vbByte and vbDecimal
+    ''' are accepted too.
     ''' </summary>
     Const vbShort = 2
 
@@ -43,11 +44,13 @@ Public Class SortCls
             BubbleSort = False
             Exit Function
         End If
+        ' An empty array has nothing to sort.
+        If A.Length = 0 Then Return True
 
         If L = 2 Then
             ' Only the first element decides the type; numbers are accepted from vbShort through
-            ' vbDouble. The other elements are compared as they are.
-            If (VarType(A(0)) < vbShort Or VarType(A(0)) > vbDouble) And VarType(A(0)) <> vbString Then
+            ' vbDouble, and Long, Byte and Decimal. The other elements are compared as they are.
+            If (VarType(A(0)) < vbShort Or VarType(A(0)) > vbDouble) And VarType(A(0)) <> vbString And VarType(A(0)) <> vbLong And VarType(A(0)) <> vbByte And VarType(A(0)) <> vbDecimal Then
                 '最初のデータが数字でない場合はエラー
                 BubbleSort = False
                 Exit Function
@@ -80,7 +83,7 @@ Public Class SortCls
         Else
             ' For a 2-D array the type is taken from A(0, 0), and the array is sorted in place
             ' without a copy.
-            If (VarType(A(0, 0)) < vbShort Or VarType(A(0, 0)) > vbDouble) And VarType(A(0, 0)) <> vbString Then
+            If (VarType(A(0, 0)) < vbShort Or VarType(A(0, 0)) > vbDouble) And VarType(A(0, 0)) <> vbString And VarType(A(0, 0)) <> vbLong And VarType(A(0, 0)) <> vbByte And VarType(A(0, 0)) <> vbDecimal Then
                 BubbleSort = False
                 Exit Function
             End If
@@ -132,9 +135,11 @@ Public Class SortCls
             QuickSort = False
             Exit Function
         End If
+        ' An empty array has nothing to sort.
+        If A.Length = 0 Then Return True
 
         If L = 2 Then
-            If (VarType(A(0)) < vbShort Or VarType(A(0)) > vbDouble) And VarType(A(0)) <> vbString Then
+            If (VarType(A(0)) < vbShort Or VarType(A(0)) > vbDouble) And VarType(A(0)) <> vbString And VarType(A(0)) <> vbLong And VarType(A(0)) <> vbByte And VarType(A(0)) <> vbDecimal Then
                 '最初のデータが数字でない場合はエラー
                 QuickSort = False
                 Exit Function
@@ -164,7 +169,7 @@ Public Class SortCls
                 Next
             End If
         Else
-            If (VarType(A(0, 0)) < vbShort Or VarType(A(0, 0)) > vbDouble) And VarType(A(0, 0)) <> vbString Then
+            If (VarType(A(0, 0)) < vbShort Or VarType(A(0, 0)) > vbDouble) And VarType(A(0, 0)) <> vbString And VarType(A(0, 0)) <> vbLong And VarType(A(0, 0)) <> vbByte And VarType(A(0, 0)) <> vbDecimal Then
                 QuickSort = False
                 Exit Function
             End If
@@ -251,7 +256,7 @@ Public Class SortCls
         'バブルソートによる文字列昇順ソート
         Dim i As Long, j As Long
         Dim k As Integer, t As Integer
-        Dim Tmp As String
+        Dim Tmp As Object
         For i = 0 To UBound(A, 2)
             For j = (i + 1) To UBound(A, 2)
                 For k = 0 To UBound(A)
@@ -277,7 +282,7 @@ Public Class SortCls
         'バブルソートによる文字列降順ソート
         Dim i As Long, j As Long
         Dim k As Integer, t As Integer
-        Dim Tmp As String
+        Dim Tmp As Object
         For i = 0 To UBound(A, 2)
             For j = (i + 1) To UBound(A, 2)
                 For k = 0 To UBound(A)

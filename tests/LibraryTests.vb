@@ -163,6 +163,22 @@ Public Class LibraryTests
             Cat(0, 2) = 2 : Cat(1, 2) = "B"
             Assert.True(Sort(Cat, True))
             Assert.Equal(New Object() {"A", "B", "C"}, {Cat(1, 0), Cat(1, 1), Cat(1, 2)})
+            ' A text column first: the numbers beside it stay numbers.
+            Dim Named(1, 1) As Object
+            Named(0, 0) = "b" : Named(1, 0) = 2.5
+            Named(0, 1) = "a" : Named(1, 1) = 1.5
+            For Each Up As Boolean In {True, False}
+                Assert.True(Sort(Named, Up))
+                Assert.Equal(If(Up, 1.5, 2.5), Named(1, 0))
+                Assert.IsType(Of Double)(Named(1, 1))
+            Next
+            Dim Longs As Long() = {3, 1, 2}
+            Assert.True(Sort(Longs, True))
+            Assert.Equal(New Long() {1, 2, 3}, Longs)
+            Dim Bytes As Byte() = {3, 1, 2}
+            Assert.True(Sort(Bytes, False))
+            Assert.Equal(New Byte() {3, 2, 1}, Bytes)
+            Assert.True(Sort(New Object() {}, True))
             Assert.False(Sort(7, True))
             Assert.False(Sort(New Object() {Nothing, 1}, True))
         Next
