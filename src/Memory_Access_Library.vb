@@ -714,8 +714,8 @@ Public Class Memory_Access_Library
             If ((DataPointer - startDP) > 100) Or (DataPointer > UBound(DataBlock)) Then j = False
         End While
 
-        If Not (DataBlock(DataPointer - 1) >= Asc("0") And DataBlock(DataPointer - 1) <= Asc("9")) Then
-            If ((DataPointer - startDP > 1) And DataBlock(DataPointer - 1) = Asc(".")) Then
+        If DataPointer = startDP OrElse Not (DataBlock(DataPointer - 1) >= Asc("0") And DataBlock(DataPointer - 1) <= Asc("9")) Then
+            If ((DataPointer - startDP > 1) AndAlso DataBlock(DataPointer - 1) = Asc(".")) Then
                 If Not (DataBlock(DataPointer - 2) >= Asc("0") And DataBlock(DataPointer - 2) <= Asc("9")) Then
                     numdat = 0.0
                     M_getnumericaldata2 = False

@@ -922,7 +922,7 @@ Public Class Spice_File_Library
                             ' 6.283185307179586 is 2π, so each entry is j·2πf·k·√(L1·L2)/50. ZP is
                             ' 1 on the diagonal, so the self term is j·ωL/50. For example, 8 nH at
                             ' 1 GHz gives about j1.005.
-                            ZZ(2 * k, 2 * m - 1, 2 * MutualLine, 2 * m - 1) = Complex.Cplex(0, 6.283185307179586 * Freq * ZP(MutualLine, k) * Math.Sqrt(MParsValue(MutualLine) * MParsValue(k)) / 50.0)
+                            ZZ(2 * k, 2 * m - 1, 2 * MutualLine, 2 * m - 1) = Complex.Cplex(0, 6.283185307179586 * Freq * ZP(MutualParts(MutualNo - 1) + MutualLine, MutualParts(MutualNo - 1) + k) * Math.Sqrt(MParsValue(MutualParts(MutualNo - 1) + MutualLine) * MParsValue(MutualParts(MutualNo - 1) + k)) / 50.0)
 
                         Next
                         ZZ(2 * k, 2 * m - 1, 2 * k - 1, 2 * m - 1) = Complex.Cplex(-1, 0)
@@ -932,7 +932,7 @@ Public Class Spice_File_Library
                         ZZ(2 * k - 1, 2 * m, 2 * k, 2 * m) = Complex.Cplex(1, 0)
                         '                K部品以外の計算
                         For MutualLine = 1 To MutualParts(MutualNo) - MutualParts(MutualNo - 1)
-                            ZZ(2 * k, 2 * m, 2 * MutualLine - 1, 2 * m) = Complex.Cplex(0, 6.283185307179586 * Freq * ZP(MutualLine, k) * Math.Sqrt(MParsValue(MutualLine) * MParsValue(k)) / 50.0)
+                            ZZ(2 * k, 2 * m, 2 * MutualLine - 1, 2 * m) = Complex.Cplex(0, 6.283185307179586 * Freq * ZP(MutualParts(MutualNo - 1) + MutualLine, MutualParts(MutualNo - 1) + k) * Math.Sqrt(MParsValue(MutualParts(MutualNo - 1) + MutualLine) * MParsValue(MutualParts(MutualNo - 1) + k)) / 50.0)
                         Next MutualLine
                         ZZ(2 * k, 2 * m, 2 * k - 1, 2 * m) += Complex.Cplex(1, 0)
                         ZZ(2 * k, 2 * m, 2 * k, 2 * m) = Complex.Cplex(-1, 0)
@@ -1014,7 +1014,7 @@ Public Class Spice_File_Library
                 For k = 1 To (MutualParts(MutualNo) - MutualParts(MutualNo - 1))
                     For m = 1 To EQDat.NumParts
 
-                        If TmpMPars(k) = EQDat.Parts(m) Then
+                        If TmpMPars(MutualParts(MutualNo - 1) + k) = EQDat.Parts(m) Then
                             NodeN(j, 2 * k - 2) = EQDat.Node(m, 0)
                             NodeN(j, 2 * k - 1) = EQDat.Node(m, 1)
 

@@ -27,6 +27,7 @@ Public Class SpiceTests
                                      New Object() {3, New String() {".SubCkt X 1 2", "R1 1 2 50"}}, _
                                      New Object() {4, New String() {".SubCkt X 1 1", "R1 1 2 50", ".ends X"}}, _
                                      New Object() {5, New String() {".SubCkt X 1 2", "Q1 1 2 50", ".ends X"}}, _
+                                     New Object() {5, New String() {".SubCkt X 1 2", "R1 1 2", ".ends X"}}, _
                                      New Object() {6, New String() {".SubCkt X 1 2", "R1 1 2 50", "R1 1 2 60", ".ends X"}}, _
                                      New Object() {7, New String() {".SubCkt X 1 2", ".ends X"}}, _
                                      New Object() {8, New String() {".SubCkt X 1 2", "L1 1 2 1n", "K1 L1 L9 0.5", ".ends X"}}, _
@@ -76,6 +77,12 @@ Public Class SpiceTests
         ' The K line first.
         E = Spice_File_Library.ReadSubCkt(Cir(".SubCkt LL 1 2", "K1 L1 L2 0.5", "L1 1 3 10n", "R1 3 4 50", "L2 4 2 10n", ".ends LL"))
         Assert.Equal(Cx.Imaginary(Z / (Z + 100)), Cx.Imaginary(Spice_File_Library.SCalcSubckt(E, 1000000000.0).S(1, 1)), 0.000000001)
+        ' A second coupled pair of 20 nH after the first: 100 Ohm and 30 nH + 60 nH.
+        E = Spice_File_Library.ReadSubCkt(Cir(".SubCkt LL 1 2", "R1 3 4 50", "L1 1 3 10n", "L2 4 5 10n", "K1 L1 L2 0.5", "L3 5 6 20n", "R2 6 7 50", "L4 7 2 20n", "K2 L3 L4 0.5", ".ends LL"))
+        Z = Cx.Cplex(100, 2 * Math.PI * 0.00000009 * 1000000000.0)
+        S = Spice_File_Library.SCalcSubckt(E, 1000000000.0)
+        Assert.Equal(Cx.ImReal(Z / (Z + 100)), Cx.ImReal(S.S(1, 1)), 0.000000001)
+        Assert.Equal(Cx.Imaginary(Z / (Z + 100)), Cx.Imaginary(S.S(1, 1)), 0.000000001)
     End Sub
 
 End Class
