@@ -200,6 +200,7 @@ HandleError:
         On Error GoTo 0
         Return No_Error
 HandleError:
+        FileClose(HeaderNum)
         If Err.Number = &H5 Then
             On Error GoTo 0
             Return File_Size_Short
@@ -257,6 +258,7 @@ HandleError:
         On Error GoTo 0
         Return No_Error
 HandleError:
+        FileClose(HeaderNum)
         If Err.Number = &H5 Then
             On Error GoTo 0
             Return File_Size_Short
@@ -405,6 +407,7 @@ HandleError:
         On Error GoTo 0
         Return No_Error
 HandleError:
+        FileClose(HeaderNum)
         If Err.Number = &H5 Then
             On Error GoTo 0
             Return File_Size_Short
