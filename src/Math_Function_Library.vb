@@ -47,7 +47,7 @@ Public Class Math_Function_Library
     End Function
 
     Public Shared Function Tanh(ByVal a As Double) As Double
-        Return Sinh(a) / Cosh(a)
+        Return Math.Tanh(a)
     End Function
 
     ''' <summary>
