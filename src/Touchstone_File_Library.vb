@@ -850,7 +850,7 @@ Public Class Touchstone_File_Library
         Return True
 
     End Function
-    Public Shared Sub TS_WriteData(ByVal TSDat As TSData, Filename As String, Optional Header As String = "", Optional FreqComment As String = "", Optional Delimiter As Boolean = True, Optional AdjustDecimal As Boolean = False)
+    Public Shared Sub TS_WriteData(ByRef TSDat As TSData, Filename As String, Optional Header As String = "", Optional FreqComment As String = "", Optional Delimiter As Boolean = True, Optional AdjustDecimal As Boolean = False)
         Dim sw As StreamWriter
         Dim i As Long
         Dim j, k As Integer
