@@ -93,6 +93,7 @@ Public Class GDraw_e
 					x1 = Int(gW * gXperPx * (m - 1 + Math.Log10(sxcnt)))
 					g.DrawLine(Pens.Gray, Gp.spLeft + x1, Gp.spTop + 1, Gp.spLeft + x1, Gp.spTop + gH - 1)
 				Next
+				x1 = Int(gW * gXperPx * m)
 				fntH = TextRenderer.MeasureText(Gp.xMin * 10 ^ m, fnt2).Height
 				If m < xcnt Then g.DrawString(Gp.xMin * 10 ^ m, fnt2, Brushes.Black, New Rectangle(Gp.spLeft - 20 + x1, Gp.spTop + gH + 10, 40, fntH), sf)
 			Next
@@ -151,6 +152,7 @@ Public Class GDraw_e
 					y1 = Int(gH * gXperPx * (m - 1 + Math.Log10(sxcnt)))
 					g.DrawLine(Pens.Gray, Gp.spLeft + 1, Gp.spTop + gH - y1, Gp.spLeft + gW - 1, Gp.spTop + gH - y1)
 				Next
+				y1 = Int(gH * gXperPx * m)
 				fntH = TextRenderer.MeasureText(Gp.yMin * 10 ^ m, fnt1).Height
 				If m < ycnt Then g.DrawString(Gp.yMin * 10 ^ m, fnt1, Brushes.Black, New Rectangle(Gp.spLeft - 45, Gp.spTop + gH - y1 - 5, 40, fntH), sfr)
 			Next
