@@ -104,6 +104,7 @@ Public Class Description_e
         lnkItem3.Location = New Point(lnk2LocationX, Y4)
 
         DescLabel.Text = PName
+        ChangeFont.Dispose()
 
         Me.FormBorderStyle = Windows.Forms.FormBorderStyle.FixedSingle
 

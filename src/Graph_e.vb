@@ -38,6 +38,7 @@ Public Class Graph_e
 
         g.Clear(Color.White)
         DrawExpandedGraph(g)
+        g.Dispose()
 
     End Sub
 
@@ -92,13 +93,16 @@ Public Class Graph_e
             ' background.
             g.Clear(Color.White)
             DrawExpandedGraph(g)
-            ' Any name not ending in ".bmp" is saved as JPEG.
-            If Sd1.FileName.Substring(Len(Sd1.FileName) - 4, 4) = ".bmp" Then
+            ' Any name not ending in ".bmp", in either case, is saved as JPEG.
+            If Sd1.FileName.Substring(Len(Sd1.FileName) - 4, 4).ToLower() = ".bmp" Then
                 bmp.Save(Sd1.FileName, System.Drawing.Imaging.ImageFormat.Bmp)
             Else
                 bmp.Save(Sd1.FileName, System.Drawing.Imaging.ImageFormat.Jpeg)
             End If
         End If
+        g.Dispose()
+        bmp.Dispose()
+        Sd1.Dispose()
 
     End Sub
 

@@ -556,6 +556,7 @@ Public Class ThisProg_e
                 e.Graphics.DrawString(Txt, TxtFont, Brushes.Black, e.Bounds.X, e.Bounds.Y + TxtHeight)
             End If
         End If
+        TxtFont.Dispose()
     End Sub
 
     ''----(Procedure)ボックスリストのセットアップ----
@@ -689,6 +690,7 @@ Public Class ThisProg_e
                 MaxWidth = j
             End If
         End If
+        TextFont.Dispose()
 
     End Sub
 
@@ -1099,6 +1101,7 @@ Public Class ThisProg_e
                     'ITEM1NO of Impeadance graph drawing
                     G1.Clear(Color.White)
                     GDraw_e.DrawGraphBox(G1, .Item1G, Imp1Gp)
+                    G1.Dispose()
                 Case 1
                     Dim G2 As Graphics = .Item2G.CreateGraphics
                     ChangeLabelText(.Item2Name, .ItemBox.Text)
@@ -1107,6 +1110,7 @@ Public Class ThisProg_e
                     'ITEM2NO of impedance graph drawing
                     G2.Clear(Color.White)
                     GDraw_e.DrawGraphBox(G2, .Item2G, Imp2Gp)
+                    G2.Dispose()
                 Case 2
                     Dim G3 As Graphics = .Item3G.CreateGraphics
                     ChangeLabelText(.Item3Name, .ItemBox.Text)
@@ -1115,9 +1119,11 @@ Public Class ThisProg_e
                     'ITEM3NO of impedance graph drawing
                     G3.Clear(Color.White)
                     GDraw_e.DrawGraphBox(G3, .Item3G, Imp3Gp)
+                    G3.Dispose()
             End Select
             Dim G4 As Graphics = .AttG.CreateGraphics
             DoAttGraphJob(GetAttGraphData, G4)
+            G4.Dispose()
 
         End With
 
@@ -2056,14 +2062,16 @@ Public Class ThisProg_e
         If sw.ShowDialog() = DialogResult.OK Then
             g.Clear(Color.White)
             GDraw_e.DrawGraphBox(g, PicBox, Gp)
-            ' Only a lowercase ".bmp" ending writes BMP; any other name is written as JPEG.
-            If sw.FileName.Substring(Len(sw.FileName) - 4, 4) = ".bmp" Then
+            ' Only a ".bmp" ending, in either case, writes BMP; any other name is written as JPEG.
+            If sw.FileName.Substring(Len(sw.FileName) - 4, 4).ToLower() = ".bmp" Then
                 BMP.Save(sw.FileName, System.Drawing.Imaging.ImageFormat.Bmp)
             Else
                 BMP.Save(sw.FileName, System.Drawing.Imaging.ImageFormat.Jpeg)
             End If
 
         End If
+        g.Dispose()
+        BMP.Dispose()
 
     End Sub
 
@@ -2161,6 +2169,7 @@ Public Class ThisProg_e
 
         g.Clear(Color.White)
         GDraw_e.DrawGraphBox(g, PicBox, Gp)
+        g.Dispose()
         Clipboard.SetImage(BMP)
         MsgBox("Copied the graph image to the clipboard.", MsgBoxStyle.OkOnly, "BELNERIA GALMERIX Filter Simulator")
 
