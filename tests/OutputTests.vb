@@ -59,10 +59,6 @@ Public Class OutputTests
         Spara.NumPorts = 2
         Dim Out As String = Path.Combine(Path.GetTempPath(), ILTable.IDTable(i).SpFile)
         Touchstone_File_Library.TS_WriteData(Spara, Out, "! " & ILTable.IDTable(i).SpFile & vbCrLf, "! Freq[MHz]", True, True)
-        ' L type saves its inductor, then its capacitor.
-        F.LButton.Checked = True
-        Dim Shown = Answering(Sub() F.SparaButton.PerformClick())
-        Assert.Equal({"Save Inductor/FerriteBeads Sparameter Data", "Save Capacitor Sparameter Data"}, Shown.Select(Function(s) s.Split("|"c)(0)))
         Dim Back As Touchstone_File_Library.TSData = Touchstone_File_Library.TS_ReadData(Out)
         Assert.Equal(Touchstone_File_Library.TS_No_Error, Back.Err)
         Touchstone_File_Library.TS_ExtractDataArray(Back)
@@ -74,15 +70,15 @@ Public Class OutputTests
                 Assert.Equal(Math_Function_Library.Complex.Imaginary(Spara.DataArray(n, Port(0), Port(1))), Math_Function_Library.Complex.Imaginary(Back.DataArray(n, Port(0), Port(1))), 0.000000001)
             Next
         Next
+        ' L type saves its inductor, then its capacitor.
+        F.LButton.Checked = True
+        Dim Shown = Answering(Sub() F.SparaButton.PerformClick())
+        Assert.Equal({"Save Inductor/FerriteBeads Sparameter Data", "Save Capacitor Sparameter Data"}, Shown.Select(Function(s) s.Split("|"c)(0)))
     End Sub
 
     <Fact>
     Public Sub SpiceFileReadsBackAsTheSamePart()
         Dim F = StartProgram()
-        ' L type saves its inductor, then its capacitor.
-        F.LButton.Checked = True
-        Dim Shown = Answering(Sub() F.SpiceButton.PerformClick())
-        Assert.Equal({"Save Inductor/FerriteBeads Spice Model Data", "Save Capacitor Spice Model Data"}, Shown.Select(Function(s) s.Split("|"c)(0)))
         Dim i As Integer = Array.FindIndex(ILTable.IDTable, Function(d) d.EqFlag)
         ' As DoSpiceSave writes it.
         Dim Spice As Spice_File_Library.EQData = DBModule.GetSpiceData(ILTable, i, ThisProg_e.DBFile)
@@ -107,6 +103,10 @@ Public Class OutputTests
         Next
         ' The shipped database holds a capacitor without an equivalent circuit.
         Assert.Contains(ILTable.IDTable.Where(Function(d, n) ILTable.ProdCode(n) = 1), Function(d) Not d.EqFlag)
+        ' L type saves its inductor, then its capacitor.
+        F.LButton.Checked = True
+        Dim Shown = Answering(Sub() F.SpiceButton.PerformClick())
+        Assert.Equal({"Save Inductor/FerriteBeads Spice Model Data", "Save Capacitor Spice Model Data"}, Shown.Select(Function(s) s.Split("|"c)(0)))
     End Sub
 
 End Class
