@@ -1,4 +1,3 @@
-Imports Math_Function_Library.Complex
 Imports System.IO
 
 Public Class DBModule
@@ -130,13 +129,13 @@ Public Class DBModule
         End If
 
         ' Size counts every header byte, including its own field. For example, a 25-byte header
-        ' leaves Seek at 26. 3 is Header_Size_Error.
+        ' leaves Seek at 26.
         If HInfo.Size = Seek(HeaderNum) - 1 Then
             'Everything is cool
         Else
             FileClose(HeaderNum)
             On Error GoTo 0
-            Return 3
+            Return Header_Size_Error
         End If
         FileClose(HeaderNum)
         On Error GoTo 0
@@ -156,7 +155,7 @@ HandleError:
     Public Shared Function ReadProdDefTable(ByRef PDTable As DBModule.ProdDefTable, ByVal Filename As String) As Byte
         On Error GoTo HandleError
         Dim HeaderNum As Integer
-        Dim HeaderOffset, IndexOffset As Short
+        Dim HeaderOffset As Short
         HeaderNum = FreeFile()
         FileOpen(HeaderNum, Filename, OpenMode.Binary)
 
@@ -188,13 +187,13 @@ HandleError:
         End While
 
         ' The size counts the table's own size field, so the read must end exactly on start +
-        ' Size. 4 is ProdDef_Size_Error.
+        ' Size.
         If HeaderOffset + PDTable.Size = Seek(HeaderNum) - 1 Then
             'Everything is cool
         Else
             FileClose(HeaderNum)
             On Error GoTo 0
-            Return 4
+            Return ProdDef_Size_Error
         End If
         FileClose(HeaderNum)
         On Error GoTo 0
@@ -215,7 +214,7 @@ HandleError:
         On Error GoTo HandleError
 
         Dim HeaderNum As Integer
-        Dim HeaderOffset, ClsOffset, IndexOffset As Short
+        Dim HeaderOffset, ClsOffset As Short
 
         HeaderNum = FreeFile()
         FileOpen(HeaderNum, Filename, OpenMode.Binary)
@@ -245,13 +244,12 @@ HandleError:
             FileGet(HeaderNum, ClsTable.ProdName(UBound(ClsTable.ProdName)))
         End While
 
-        ' 5 is Cls_Size_Error.
         If HeaderOffset + ClsOffset + ClsTable.Size = Seek(HeaderNum) - 1 Then
             'Everything is cool
         Else
             FileClose(HeaderNum)
             On Error GoTo 0
-            Return 5
+            Return Cls_Size_Error
         End If
 
         FileClose(HeaderNum)
@@ -274,7 +272,7 @@ HandleError:
 
         Dim HeaderNum As Integer
         Dim HeaderOffset, ClsOffset, IndexOffset As Short
-        Dim DescOffset, DescSize As Short
+        Dim DescSize As Short
         Dim TempSeek As Integer
         Dim TempDescSize As Byte
 
@@ -394,13 +392,12 @@ HandleError:
             Seek(HeaderNum, TempSeek)
         End While
 
-        ' 6 is ItemList_Size_Error.
         If HeaderOffset + ClsOffset + IndexOffset + ILTable.Size = Seek(HeaderNum) - 1 Then
             'Everything is cool
         Else
             FileClose(HeaderNum)
             On Error GoTo 0
-            Return 6
+            Return ItemList_Size_Error
         End If
 
         FileClose(HeaderNum)
@@ -422,19 +419,18 @@ HandleError:
         Dim TSDataOut As Touchstone_File_Library.TSData
 
         Dim HeaderNum As Integer
-        Dim HeaderSize, SpVerFlag, EqFlag, NumberOfPreviousFiles As Byte
-        Dim PrevFileSize As Short
-        Dim NumPoints As Integer 'Long size
+        Dim CRYearSize, EqControlNumberSize, SpControlNumberSize As Byte
+        Dim DescSize As Short
+        Dim SpBlockSize As Integer 'Long size
         Dim Extra As Byte 'Byte size
-        Dim ExtraInt As Integer
         Dim i1, i2, i3 As Integer
         Dim j As Integer
 
         ReadHeaderInfo(HInfo, Filename)
 
-        ' CInt(True) is -1, so SpVerFlag is 2 when the header has a DB version string and 0
+        ' CInt(True) is -1, so CRYearSize is 2 when the header has a DB version string and 0
         ' otherwise. That is the width of the CRYear Short, which only such files store.
-        SpVerFlag = Math.Abs(CInt(HInfo.sDBVersion <> "")) * 2
+        CRYearSize = Math.Abs(CInt(HInfo.sDBVersion <> "")) * 2
         Dim RE, IM As Double
 
         Dim FILE_PARAM As Integer
@@ -450,32 +446,31 @@ HandleError:
         FileOpen(HeaderNum, Filename, OpenMode.Binary)
 
         Seek(HeaderNum, ILTable.ItemAddr(i)) '2 byte
-        FileGet(HeaderNum, PrevFileSize)
+        FileGet(HeaderNum, DescSize)
 
         ' ItemAddr points at the description's 2-byte length. +2 skips that length and
-        ' +PrevFileSize skips the description, so the byte at +3 is the length byte before the
+        ' +DescSize skips the description, so the byte at +3 is the length byte before the
         ' S-parameter control number.
-        Seek(HeaderNum, ILTable.ItemAddr(i) + PrevFileSize + 3)
-        FileGet(HeaderNum, NumberOfPreviousFiles) '1 byte
+        Seek(HeaderNum, ILTable.ItemAddr(i) + DescSize + 3)
+        FileGet(HeaderNum, SpControlNumberSize) '1 byte
         'Now decide wether we need to jump over previous file
         If ILTable.IDTable(i).EqFlag Then
             'Have to read size of Eq file to determine if we need to jump over
-            Seek(HeaderNum, ILTable.ItemAddr(i) + PrevFileSize + NumberOfPreviousFiles + SpVerFlag + 7)
-            ' With EqFlag set, this byte is the length byte before the equivalent-circuit control
-            ' number, used below to skip that string.
-            FileGet(HeaderNum, EqFlag)
+            Seek(HeaderNum, ILTable.ItemAddr(i) + DescSize + SpControlNumberSize + CRYearSize + 7)
+            FileGet(HeaderNum, EqControlNumberSize)
             j = 0
         Else
             j = -2
         End If
 
         ' Start of the S-parameter block. With EqFlag set, j = 0 makes this ItemAddr +
-        ' PrevFileSize + NumberOfPreviousFiles + EqFlag + 2 * SpVerFlag + 8, which also skips the
-        ' equivalent-circuit control number and its CRYear. Without it, j = -2 makes it ItemAddr +
-        ' PrevFileSize + NumberOfPreviousFiles + SpVerFlag + 6, and EqFlag stays 0.
-        Seek(HeaderNum, ILTable.ItemAddr(i) + PrevFileSize + NumberOfPreviousFiles + EqFlag + SpVerFlag * (1 + (j + 2) / 2) + j + 8)
+        ' DescSize + SpControlNumberSize + EqControlNumberSize + 2 * CRYearSize + 8, which also
+        ' skips the equivalent-circuit control number and its CRYear. Without it, j = -2 makes it
+        ' ItemAddr + DescSize + SpControlNumberSize + CRYearSize + 6, and EqControlNumberSize
+        ' stays 0.
+        Seek(HeaderNum, ILTable.ItemAddr(i) + DescSize + SpControlNumberSize + EqControlNumberSize + CRYearSize * (1 + (j + 2) / 2) + j + 8)
 
-        FileGet(HeaderNum, NumPoints)
+        FileGet(HeaderNum, SpBlockSize)
         FileGet(HeaderNum, Extra)
         ILTable.IDTable(i).SpFile = Space(Extra)
         FileGet(HeaderNum, ILTable.IDTable(i).SpFile)
@@ -528,41 +523,38 @@ HandleError:
         Dim EQDataOut As Spice_File_Library.EQData
 
         Dim HeaderNum As Integer
-        Dim HeaderSize, SpVerFlag, EqVerFlag, NumberOfPreviousFiles As Byte
-        Dim PrevFileSize As Short
-        Dim SpiceFileSize, EqFileSize As Integer
+        Dim CRYearSize, EqControlNumberSize, SpControlNumberSize As Byte
+        Dim DescSize As Short
+        Dim SpBlockSize, EqBlockSize As Integer
         Dim Extra As Byte 'Byte size
-        Dim PartCount, NodeTemp As Short 'Integer size
+        Dim NodeTemp As Short 'Integer size
         Dim ValueTemp As Double '8 byte size
         Dim i1 As Integer
-        Dim j As Integer
 
         ReadHeaderInfo(HInfo, Filename)
 
-        SpVerFlag = Math.Abs(CInt(HInfo.sDBVersion <> "")) * 2
+        CRYearSize = Math.Abs(CInt(HInfo.sDBVersion <> "")) * 2
 
         HeaderNum = FreeFile()
         FileOpen(HeaderNum, Filename, OpenMode.Binary)
 
         Seek(HeaderNum, ILTable.ItemAddr(i))
-        FileGet(HeaderNum, PrevFileSize)
+        FileGet(HeaderNum, DescSize)
 
-        Seek(HeaderNum, ILTable.ItemAddr(i) + PrevFileSize + 3)
-        FileGet(HeaderNum, NumberOfPreviousFiles)
+        Seek(HeaderNum, ILTable.ItemAddr(i) + DescSize + 3)
+        FileGet(HeaderNum, SpControlNumberSize)
 
-        Seek(HeaderNum, ILTable.ItemAddr(i) + PrevFileSize + NumberOfPreviousFiles + SpVerFlag + 7)
-        ' Same length byte as at this offset in GetSparaData, before the equivalent-circuit
-        ' control number.
-        FileGet(HeaderNum, EqVerFlag) '1 byte
+        Seek(HeaderNum, ILTable.ItemAddr(i) + DescSize + SpControlNumberSize + CRYearSize + 7)
+        FileGet(HeaderNum, EqControlNumberSize) '1 byte
 
-        Seek(HeaderNum, ILTable.ItemAddr(i) + PrevFileSize + NumberOfPreviousFiles + EqVerFlag + SpVerFlag * 2 + 8)
-        FileGet(HeaderNum, SpiceFileSize) '4 byte
+        Seek(HeaderNum, ILTable.ItemAddr(i) + DescSize + SpControlNumberSize + EqControlNumberSize + CRYearSize * 2 + 8)
+        FileGet(HeaderNum, SpBlockSize) '4 byte
 
-        ' Skipping SpiceFileSize bytes from the Integer's position reaches the equivalent-circuit
+        ' Skipping SpBlockSize bytes from the Integer's position reaches the equivalent-circuit
         ' block.
-        Seek(HeaderNum, ILTable.ItemAddr(i) + PrevFileSize + NumberOfPreviousFiles + EqVerFlag + SpiceFileSize + SpVerFlag * 2 + 8)
+        Seek(HeaderNum, ILTable.ItemAddr(i) + DescSize + SpControlNumberSize + EqControlNumberSize + SpBlockSize + CRYearSize * 2 + 8)
 
-        FileGet(HeaderNum, EqFileSize) '4 byte
+        FileGet(HeaderNum, EqBlockSize) '4 byte
         FileGet(HeaderNum, Extra) '1 byte
         ILTable.IDTable(i).EqFile = Space(Extra)
         FileGet(HeaderNum, ILTable.IDTable(i).EqFile)
@@ -582,7 +574,7 @@ HandleError:
         i1 = 1
         ' Stops at the end of the equivalent-circuit block, or at end of file if the stored sizes
         ' go past it.
-        While Seek(HeaderNum) < ILTable.ItemAddr(i) + PrevFileSize + NumberOfPreviousFiles + EqVerFlag + SpiceFileSize + EqFileSize + SpVerFlag * 2 + 8 AndAlso Not EOF(HeaderNum)
+        While Seek(HeaderNum) < ILTable.ItemAddr(i) + DescSize + SpControlNumberSize + EqControlNumberSize + SpBlockSize + EqBlockSize + CRYearSize * 2 + 8 AndAlso Not EOF(HeaderNum)
             'End of the file
             If i1 > UBound(EQDataOut.Parts) Then
                 ' Capacity doubles. ReDim Preserve cannot change Node's first dimension, so Node
@@ -632,22 +624,22 @@ HandleError:
         ' File size is checked before any table is parsed. The first nonzero status is returned
         ' and later steps are skipped.
         Status = ExamDBFileSize(Filename)
-        If Status > 0 Then
+        If Status <> No_Error Then
             Return Status
         End If
 
         Status = ReadHeaderInfo(HInfo, Filename)
-        If Status > 0 Then
+        If Status <> No_Error Then
             Return Status
         End If
 
         Status = ReadProdDefTable(PDTable, Filename)
-        If Status > 0 Then
+        If Status <> No_Error Then
             Return Status
         End If
 
         Status = ReadClsTable(ClsTable, Filename)
-        If Status > 0 Then
+        If Status <> No_Error Then
             Return Status
         End If
 
@@ -795,25 +787,25 @@ HandleError:
 
     Private Shared Function ScaledCValue(ByVal Cap As Double) As String
         If Cap < 10 ^ -14 Then
-            ScaledCValue = Get5DigitVal((Cap * 10 ^ 15)) & "f"
+            ScaledCValue = Get5DigitVal(Cap * 10 ^ 15) & "f"
         ElseIf Cap < 10 ^ -8 Then
-            ScaledCValue = Get5DigitVal((Cap * 10 ^ 12)) & "p"
+            ScaledCValue = Get5DigitVal(Cap * 10 ^ 12) & "p"
         Else
-            ScaledCValue = Get5DigitVal((Cap * 10 ^ 6)) & "u"
+            ScaledCValue = Get5DigitVal(Cap * 10 ^ 6) & "u"
         End If
     End Function
 
     Private Shared Function ScaledRValue(ByVal Res As Double) As String
         ' Anything under 0.1 ohm, zero included, is written in milliohms; 0.05 gives "50m".
         If Res < 0.1 Then
-            ScaledRValue = Get5DigitVal((Res * 1000)) & "m"
+            ScaledRValue = Get5DigitVal(Res * 1000) & "m"
         ElseIf Res >= 10 ^ 9 Then
-            ScaledRValue = Get5DigitVal((Res * 10 ^ -9)) & "G"
+            ScaledRValue = Get5DigitVal(Res * 10 ^ -9) & "G"
         ElseIf Res >= 10 ^ 6 Then
             ' SPICE reads "M" as milli, so mega is written "Meg".
-            ScaledRValue = Get5DigitVal((Res * 10 ^ -6)) & "Meg"
+            ScaledRValue = Get5DigitVal(Res * 10 ^ -6) & "Meg"
         ElseIf Res >= 1000 Then
-            ScaledRValue = Get5DigitVal((Res * 10 ^ -3)) & "k"
+            ScaledRValue = Get5DigitVal(Res * 10 ^ -3) & "k"
         Else
             ScaledRValue = Get5DigitVal(Res)
         End If
@@ -821,13 +813,13 @@ HandleError:
 
     Private Shared Function ScaledLValue(ByVal Ind As Double) As String
         If Ind < 10 ^ -14 Then
-            ScaledLValue = Get5DigitVal((Ind * 10 ^ 15)) & "f"
+            ScaledLValue = Get5DigitVal(Ind * 10 ^ 15) & "f"
         ElseIf Ind < 10 ^ -11 Then
-            ScaledLValue = Get5DigitVal((Ind * 10 ^ 12)) & "p"
+            ScaledLValue = Get5DigitVal(Ind * 10 ^ 12) & "p"
         ElseIf Ind < 10 ^ -8 Then
-            ScaledLValue = Get5DigitVal((Ind * 10 ^ 9)) & "n"
+            ScaledLValue = Get5DigitVal(Ind * 10 ^ 9) & "n"
         Else
-            ScaledLValue = Get5DigitVal((Ind * 10 ^ 6)) & "u"
+            ScaledLValue = Get5DigitVal(Ind * 10 ^ 6) & "u"
         End If
     End Function
 
