@@ -6,12 +6,6 @@
 Public Class SortCls
 
     ''' <summary>
-    ''' Lowest VarType code accepted as numeric; vbDouble is the highest, and vbLong, vbByte and vbDecimal
-    ''' are accepted too.
-    ''' </summary>
-    Const vbShort = 2
-
-    ''' <summary>
     ''' A is passed ByVal, but an array is a reference, so the caller's array is reordered in place.
     ''' </summary>
     Public Function BubbleSort(ByVal A As Object, Optional ByVal UpDown As Boolean = True) As Boolean
@@ -48,9 +42,10 @@ Public Class SortCls
         If A.Length = 0 Then Return True
 
         If L = 2 Then
-            ' Only the first element decides the type; numbers are accepted from vbShort through
-            ' vbDouble, and Long, Byte and Decimal. The other elements are compared as they are.
-            If (VarType(A(0)) < vbShort Or VarType(A(0)) > vbDouble) And VarType(A(0)) <> vbString And VarType(A(0)) <> vbLong And VarType(A(0)) <> vbByte And VarType(A(0)) <> vbDecimal Then
+            ' Only the first element decides the type; numbers are accepted from VariantType.Short
+            ' through vbDouble, and Long, Byte and Decimal. The other elements are compared as they
+            ' are.
+            If (VarType(A(0)) < VariantType.Short Or VarType(A(0)) > vbDouble) And VarType(A(0)) <> vbString And VarType(A(0)) <> vbLong And VarType(A(0)) <> vbByte And VarType(A(0)) <> vbDecimal Then
                 '最初のデータが数字でない場合はエラー
                 BubbleSort = False
                 Exit Function
@@ -83,7 +78,7 @@ Public Class SortCls
         Else
             ' For a 2-D array the type is taken from A(0, 0), and the array is sorted in place
             ' without a copy.
-            If (VarType(A(0, 0)) < vbShort Or VarType(A(0, 0)) > vbDouble) And VarType(A(0, 0)) <> vbString And VarType(A(0, 0)) <> vbLong And VarType(A(0, 0)) <> vbByte And VarType(A(0, 0)) <> vbDecimal Then
+            If (VarType(A(0, 0)) < VariantType.Short Or VarType(A(0, 0)) > vbDouble) And VarType(A(0, 0)) <> vbString And VarType(A(0, 0)) <> vbLong And VarType(A(0, 0)) <> vbByte And VarType(A(0, 0)) <> vbDecimal Then
                 BubbleSort = False
                 Exit Function
             End If
@@ -139,7 +134,7 @@ Public Class SortCls
         If A.Length = 0 Then Return True
 
         If L = 2 Then
-            If (VarType(A(0)) < vbShort Or VarType(A(0)) > vbDouble) And VarType(A(0)) <> vbString And VarType(A(0)) <> vbLong And VarType(A(0)) <> vbByte And VarType(A(0)) <> vbDecimal Then
+            If (VarType(A(0)) < VariantType.Short Or VarType(A(0)) > vbDouble) And VarType(A(0)) <> vbString And VarType(A(0)) <> vbLong And VarType(A(0)) <> vbByte And VarType(A(0)) <> vbDecimal Then
                 '最初のデータが数字でない場合はエラー
                 QuickSort = False
                 Exit Function
@@ -169,7 +164,7 @@ Public Class SortCls
                 Next
             End If
         Else
-            If (VarType(A(0, 0)) < vbShort Or VarType(A(0, 0)) > vbDouble) And VarType(A(0, 0)) <> vbString And VarType(A(0, 0)) <> vbLong And VarType(A(0, 0)) <> vbByte And VarType(A(0, 0)) <> vbDecimal Then
+            If (VarType(A(0, 0)) < VariantType.Short Or VarType(A(0, 0)) > vbDouble) And VarType(A(0, 0)) <> vbString And VarType(A(0, 0)) <> vbLong And VarType(A(0, 0)) <> vbByte And VarType(A(0, 0)) <> vbDecimal Then
                 QuickSort = False
                 Exit Function
             End If
