@@ -20,7 +20,7 @@ Public Class GDraw_e
 
 		Dim gW As Integer
 		Dim gH As Integer
-		Dim gXperPx As Double
+		Dim gDivRatio As Double
 		Dim m As Integer
 		Dim xcnt As Integer
 		Dim sxcnt As Integer
@@ -85,23 +85,23 @@ Public Class GDraw_e
 		If Gp.xLog Then
 			' This is the number of whole decades, so 10 to 10000 gives 3.
 			xcnt = Math.Log10(Gp.xMax) - Math.Log10(Gp.xMin)
-			gXperPx = 1 / xcnt
+			gDivRatio = 1 / xcnt
 			' Grid lines are drawn at 2 to 9 times each decade. The last decade gets no label
 			' because xMax is already printed.
 			For m = 1 To xcnt
 				For sxcnt = 2 To 9
-					x1 = Int(gW * gXperPx * (m - 1 + Math.Log10(sxcnt)))
+					x1 = Int(gW * gDivRatio * (m - 1 + Math.Log10(sxcnt)))
 					g.DrawLine(Pens.Gray, Gp.spLeft + x1, Gp.spTop + 1, Gp.spLeft + x1, Gp.spTop + gH - 1)
 				Next
-				x1 = Int(gW * gXperPx * m)
+				x1 = Int(gW * gDivRatio * m)
 				fntH = TextRenderer.MeasureText(Gp.xMin * 10 ^ m, fnt2).Height
 				If m < xcnt Then g.DrawString(Gp.xMin * 10 ^ m, fnt2, Brushes.Black, New Rectangle(Gp.spLeft - 20 + x1, Gp.spTop + gH + 10, 40, fntH), sf)
 			Next
 		Else
 			' This is the fraction of the plot width per division, so xDiv 10 over 0 to 100 gives
 			' 0.1. The loop stops before the right frame line.
-			gXperPx = Gp.xDiv / (Gp.xMax - Gp.xMin)
-			x1 = Int(gW * gXperPx)
+			gDivRatio = Gp.xDiv / (Gp.xMax - Gp.xMin)
+			x1 = Int(gW * gDivRatio)
 			m = 1
 			Do Until x1 >= gW
 				g.DrawLine(Pens.Gray, Gp.spLeft + x1, Gp.spTop + 1, Gp.spLeft + x1, Gp.spTop + gH - 1)
@@ -115,7 +115,7 @@ Public Class GDraw_e
 					g.DrawString(Gp.xMin + Gp.xDiv * m, fnt2, Brushes.Black, New Rectangle(Gp.spLeft - 20 + x1, Gp.spTop + gH + 10, 40, fntH), sf)
 				End If
 				m += 1
-				x1 = Int(gW * gXperPx * m)
+				x1 = Int(gW * gDivRatio * m)
 			Loop
 		End If
 
@@ -146,19 +146,19 @@ Public Class GDraw_e
 
 		If Gp.yLog Then
 			ycnt = Math.Log10(Gp.yMax) - Math.Log10(Gp.yMin)
-			gXperPx = 1 / ycnt
+			gDivRatio = 1 / ycnt
 			For m = 1 To ycnt
 				For sxcnt = 2 To 9
-					y1 = Int(gH * gXperPx * (m - 1 + Math.Log10(sxcnt)))
+					y1 = Int(gH * gDivRatio * (m - 1 + Math.Log10(sxcnt)))
 					g.DrawLine(Pens.Gray, Gp.spLeft + 1, Gp.spTop + gH - y1, Gp.spLeft + gW - 1, Gp.spTop + gH - y1)
 				Next
-				y1 = Int(gH * gXperPx * m)
+				y1 = Int(gH * gDivRatio * m)
 				fntH = TextRenderer.MeasureText(Gp.yMin * 10 ^ m, fnt1).Height
 				If m < ycnt Then g.DrawString(Gp.yMin * 10 ^ m, fnt1, Brushes.Black, New Rectangle(Gp.spLeft - 45, Gp.spTop + gH - y1 - 5, 40, fntH), sfr)
 			Next
 		Else
-			gXperPx = Gp.yDiv / (Gp.yMax - Gp.yMin)
-			y1 = Int(gH * gXperPx)
+			gDivRatio = Gp.yDiv / (Gp.yMax - Gp.yMin)
+			y1 = Int(gH * gDivRatio)
 			m = 1
 			Do Until y1 >= gH
 				g.DrawLine(Pens.Gray, Gp.spLeft + 1, Gp.spTop + gH - y1, Gp.spLeft + gW - 1, Gp.spTop + gH - y1)
@@ -170,13 +170,13 @@ Public Class GDraw_e
 					g.DrawString(Gp.yMin + Gp.yDiv * m, fnt2, Brushes.Black, New Rectangle(Gp.spLeft - 45, Gp.spTop + gH - y1 - 5, 40, fntH), sfr)
 				End If
 				m += 1
-				y1 = Int(gH * gXperPx * m)
+				y1 = Int(gH * gDivRatio * m)
 			Loop
 		End If
 
 		For m = 0 To UBound(Gp.Dat)
-			If Gp.Dat(m).gScattered Then
-				' When gScattered is set, points ycnt-1 and ycnt are joined, so a series with one
+			If Gp.Dat(m).gPolyline Then
+				' When gPolyline is set, points ycnt-1 and ycnt are joined, so a series with one
 				' point draws nothing. Otherwise each point becomes a vertical bar.
 				For ycnt = 1 To UBound(Gp.Dat(m).x)
 					If Gp.xLog Then
@@ -352,7 +352,7 @@ Public Class GDraw_e
 			Public x() As Double				'表示する点の座標の集合を示す．
 			Public y() As Double				'表示する点の座標の集合を示す．
 			Public gColor As Pen				'グラフを描画するためのPenオブジェクトを示す．
-			Public gScattered As Boolean		'点が散布図かどうか（False:折れ線で描画，True:散布図で描画）
+			Public gPolyline As Boolean		'点を折れ線で結ぶかどうか（True:折れ線で描画，False:縦棒で描画）
 			Public Labelname As String
 			Public lColor As Brush
 			Public lx As Integer

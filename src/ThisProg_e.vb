@@ -1988,8 +1988,8 @@ Public Class ThisProg_e
         ReDim Gp.Dat(1)
         Gp.Dat(0).gColor = Pens.Blue
         Gp.Dat(1).gColor = Pens.Red
-        Gp.Dat(0).gScattered = True
-        Gp.Dat(1).gScattered = True
+        Gp.Dat(0).gPolyline = True
+        Gp.Dat(1).gPolyline = True
         Gp.Dat(0).Labelname = "Z"
         Gp.Dat(1).Labelname = "ESR"
         Gp.Dat(0).lColor = Brushes.Blue
@@ -2013,9 +2013,9 @@ Public Class ThisProg_e
         Gp.Dat(0).gColor = Pens.Blue
         Gp.Dat(1).gColor = Pens.Red
         Gp.Dat(2).gColor = Pens.Green
-        Gp.Dat(0).gScattered = True
-        Gp.Dat(1).gScattered = True
-        Gp.Dat(2).gScattered = True
+        Gp.Dat(0).gPolyline = True
+        Gp.Dat(1).gPolyline = True
+        Gp.Dat(2).gPolyline = True
         Gp.Dat(0).Labelname = "Z"
         Gp.Dat(1).Labelname = "R"
         Gp.Dat(2).Labelname = "X"
@@ -2039,8 +2039,8 @@ Public Class ThisProg_e
         ReDim Gp.Dat(1)
         Gp.Dat(0).gColor = Pens.Blue
         Gp.Dat(1).gColor = Pens.Red
-        Gp.Dat(0).gScattered = True
-        Gp.Dat(1).gScattered = True
+        Gp.Dat(0).gPolyline = True
+        Gp.Dat(1).gPolyline = True
         Gp.Dat(0).Labelname = "Filter"
         Gp.Dat(1).Labelname = "Capacitor Only"
         Gp.Dat(0).lColor = Brushes.Blue
