@@ -733,7 +733,7 @@ Public Class Touchstone_File_Library
 
     End Function
     Public Shared Function TS_DataTransform(ByRef TSDat As TSData, ByRef NewDataFormat As String) As Boolean
-        Dim RayleighTemp, PhaseTemp As Double
+        Dim ReTemp, ImTemp As Double
         Dim i As Long
         Dim k As Integer
         Dim j As Integer
@@ -748,10 +748,10 @@ Public Class Touchstone_File_Library
                         For i = 0 To TSDat.NumPoints - 1
                             For k = 1 To TSDat.NumPorts
                                 For j = 1 To TSDat.NumPorts
-                                    RayleighTemp = ImAbs(TSDat.DataArray(i, k, j))
-                                    PhaseTemp = ImArg(TSDat.DataArray(i, k, j)) * 180 / Math.PI
-                                    TSDat.DataArray(i, k, j) = SetReal(TSDat.DataArray(i, k, j), RayleighTemp)
-                                    TSDat.DataArray(i, k, j) = SetImag(TSDat.DataArray(i, k, j), PhaseTemp)
+                                    ReTemp = ImAbs(TSDat.DataArray(i, k, j))
+                                    ImTemp = ImArg(TSDat.DataArray(i, k, j)) * 180 / Math.PI
+                                    TSDat.DataArray(i, k, j) = SetReal(TSDat.DataArray(i, k, j), ReTemp)
+                                    TSDat.DataArray(i, k, j) = SetImag(TSDat.DataArray(i, k, j), ImTemp)
 
                                 Next j
                             Next k
@@ -764,10 +764,10 @@ Public Class Touchstone_File_Library
                                     ' This is 20*log10 of the magnitude, so 0.1 gives -20 dB and a
                                     ' zero magnitude gives negative infinity. The angle is stored
                                     ' in degrees.
-                                    RayleighTemp = 20 * Math.Log(ImAbs(TSDat.DataArray(i, k, j))) / Math.Log(10)
-                                    PhaseTemp = ImArg(TSDat.DataArray(i, k, j)) * 180 / Math.PI
-                                    TSDat.DataArray(i, k, j) = SetReal(TSDat.DataArray(i, k, j), RayleighTemp)
-                                    TSDat.DataArray(i, k, j) = SetImag(TSDat.DataArray(i, k, j), PhaseTemp)
+                                    ReTemp = 20 * Math.Log(ImAbs(TSDat.DataArray(i, k, j))) / Math.Log(10)
+                                    ImTemp = ImArg(TSDat.DataArray(i, k, j)) * 180 / Math.PI
+                                    TSDat.DataArray(i, k, j) = SetReal(TSDat.DataArray(i, k, j), ReTemp)
+                                    TSDat.DataArray(i, k, j) = SetImag(TSDat.DataArray(i, k, j), ImTemp)
 
                                 Next j
                             Next k
@@ -784,10 +784,10 @@ Public Class Touchstone_File_Library
                         For i = 0 To TSDat.NumPoints - 1
                             For k = 1 To TSDat.NumPorts
                                 For j = 1 To TSDat.NumPorts
-                                    RayleighTemp = ImReal(TSDat.DataArray(i, k, j)) * Math.Cos(Imaginary(TSDat.DataArray(i, k, j)) * Math.PI / 180)
-                                    PhaseTemp = ImReal(TSDat.DataArray(i, k, j)) * Math.Sin(Imaginary(TSDat.DataArray(i, k, j)) * Math.PI / 180)
-                                    TSDat.DataArray(i, k, j) = SetReal(TSDat.DataArray(i, k, j), RayleighTemp)
-                                    TSDat.DataArray(i, k, j) = SetImag(TSDat.DataArray(i, k, j), PhaseTemp)
+                                    ReTemp = ImReal(TSDat.DataArray(i, k, j)) * Math.Cos(Imaginary(TSDat.DataArray(i, k, j)) * Math.PI / 180)
+                                    ImTemp = ImReal(TSDat.DataArray(i, k, j)) * Math.Sin(Imaginary(TSDat.DataArray(i, k, j)) * Math.PI / 180)
+                                    TSDat.DataArray(i, k, j) = SetReal(TSDat.DataArray(i, k, j), ReTemp)
+                                    TSDat.DataArray(i, k, j) = SetImag(TSDat.DataArray(i, k, j), ImTemp)
 
                                 Next j
                             Next k
@@ -821,10 +821,10 @@ Public Class Touchstone_File_Library
                                     ' place, because the next two lines read it back through
                                     ' ImReal. Example: -6 dB gives about 0.501.
                                     TSDat.DataArray(i, k, j) = SetReal(TSDat.DataArray(i, k, j), 10 ^ (ImReal(TSDat.DataArray(i, k, j)) / 20))
-                                    RayleighTemp = ImReal(TSDat.DataArray(i, k, j)) * Math.Cos(Imaginary(TSDat.DataArray(i, k, j)) * Math.PI / 180)
-                                    PhaseTemp = ImReal(TSDat.DataArray(i, k, j)) * Math.Sin(Imaginary(TSDat.DataArray(i, k, j)) * Math.PI / 180)
-                                    TSDat.DataArray(i, k, j) = SetReal(TSDat.DataArray(i, k, j), RayleighTemp)
-                                    TSDat.DataArray(i, k, j) = SetImag(TSDat.DataArray(i, k, j), PhaseTemp)
+                                    ReTemp = ImReal(TSDat.DataArray(i, k, j)) * Math.Cos(Imaginary(TSDat.DataArray(i, k, j)) * Math.PI / 180)
+                                    ImTemp = ImReal(TSDat.DataArray(i, k, j)) * Math.Sin(Imaginary(TSDat.DataArray(i, k, j)) * Math.PI / 180)
+                                    TSDat.DataArray(i, k, j) = SetReal(TSDat.DataArray(i, k, j), ReTemp)
+                                    TSDat.DataArray(i, k, j) = SetImag(TSDat.DataArray(i, k, j), ImTemp)
 
                                 Next j
                             Next k
