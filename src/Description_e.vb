@@ -13,7 +13,7 @@ Public Class Description_e
         wStr = Space(4) & "Web Link : "
 
         ' The links start where the "Web Link : " text ends on the label.
-        Dim lnk2LocationX = DescLabel.Left + System.Windows.Forms.TextRenderer.MeasureText(wStr, ChangeFont).Width
+        Dim lnkLocationX = DescLabel.Left + System.Windows.Forms.TextRenderer.MeasureText(wStr, ChangeFont).Width
 
         Dim i As Integer, LMOn As Boolean
 
@@ -97,11 +97,11 @@ Public Class Description_e
         DescClose.Location = New Point((Me.ClientSize.Width / 2) + 10, Me.ClientSize.Height - 50)
 
         If LMOn = True Then
-            lnkItem1.Location = New Point(lnk2LocationX, Y2)
+            lnkItem1.Location = New Point(lnkLocationX, Y2)
         End If
 
-        lnkItem2.Location = New Point(lnk2LocationX, Y3)
-        lnkItem3.Location = New Point(lnk2LocationX, Y4)
+        lnkItem2.Location = New Point(lnkLocationX, Y3)
+        lnkItem3.Location = New Point(lnkLocationX, Y4)
 
         DescLabel.Text = PName
         ChangeFont.Dispose()
