@@ -350,7 +350,7 @@ Public Class ElectricCalc_Library
         Flag = True
         ' Frequencies are converted to Hz for ω = 2πf. Every exit after this must restore
         ' FreqType.
-        Touchstone_File_Library.TS_UnitTransform(TSDat, "HZ")
+        Touchstone_File_Library.TS_UnitTransform(TSDat, Touchstone_File_Library.TS_HZ)
         i = 1
         ' Im(S11) = 2·Z0·X/|2·Z0+Z|² for a series element with real Z0, so its sign is the sign of
         ' the reactance. The scan stops at the first non-capacitive point, and j ends at
@@ -535,7 +535,7 @@ Public Class ElectricCalc_Library
         FreqType = TSDat.FreqType
 
         Flag = True
-        Touchstone_File_Library.TS_UnitTransform(TSDat, "HZ")
+        Touchstone_File_Library.TS_UnitTransform(TSDat, Touchstone_File_Library.TS_HZ)
 
         ' Any negative Rdc, including the default, means the real part at the first point is used
         ' as the DC resistance.

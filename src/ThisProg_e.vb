@@ -384,9 +384,9 @@ Public Class ThisProg_e
 
             ' The file is written in MHz as S-parameters in real/imaginary pairs, with a 50 Ohm
             ' reference and two ports.
-            Spara.FreqType = "MHZ"
-            Spara.ParamType = "S"
-            Spara.DataFormat = "RI"
+            Spara.FreqType = Touchstone_File_Library.TS_MHZ
+            Spara.ParamType = Touchstone_File_Library.TS_S
+            Spara.DataFormat = Touchstone_File_Library.TS_RI
 
             Spara.RefRes = 50.0
             Spara.NumPorts = 2
@@ -698,7 +698,7 @@ Public Class ThisProg_e
     ' 機能；ボックスリストのセットアップ
     ' 戻値；なし
     ''----
-    Public Shared Sub ReLoadBoxList(Optional ByVal KeepCode As Byte = 0)
+    Public Shared Sub ReLoadBoxList(Optional ByVal KeepCode As Byte = CBox_All_Clear)
         ' Refills the four selection boxes for the current slot. KeepCode names the box the user
         ' just changed: that box keeps its items, and the others are rebuilt, each filtered by the
         ' selections in the remaining boxes. CBox_All_Clear instead restores the slot's remembered
@@ -707,7 +707,6 @@ Public Class ThisProg_e
         Dim sSize() As Object
         Dim sChr() As Object
         Dim sItem() As Object
-        Dim oPartsTag As Boolean = True
 
         Dim nCls As Integer
         Dim strCls As String
@@ -718,8 +717,8 @@ Public Class ThisProg_e
 
         Dim i As Integer
         Dim j As Integer
-        Dim Resultstack As Integer
-        Dim Lenstack As Integer
+        Dim Slot As Integer
+        Dim TextWidth As Integer
         Dim ConFirm As Boolean
 
         With SelbeLio
@@ -740,37 +739,37 @@ Public Class ThisProg_e
             ' Inductor and 1 is Ferrite Bead. ChangeSelectedItem uses the same formula, and the
             ' two must agree.
             If .TButton.Checked Then
-                Resultstack = .oPartsBox.SelectedIndex * 2 + .KindBox.SelectedIndex
+                Slot = .oPartsBox.SelectedIndex * 2 + .KindBox.SelectedIndex
             ElseIf .PIButton.Checked Then
-                Resultstack = 5 + .oPartsBox.SelectedIndex + .KindBox.SelectedIndex
+                Slot = 5 + .oPartsBox.SelectedIndex + .KindBox.SelectedIndex
             Else
-                Resultstack = 9 + .oPartsBox.SelectedIndex * 2 + .KindBox.SelectedIndex
+                Slot = 9 + .oPartsBox.SelectedIndex * 2 + .KindBox.SelectedIndex
             End If
 
             ' CBox_All_Clear restores the remembered selections for this slot. The other codes
             ' save the kept box's text for this slot.
             Select Case KeepCode
                 Case CBox_All_Clear
-                    .CatBox.Text = SelbeLio.sCat(Resultstack)
-                    .SizeBox.Text = SelbeLio.sSize(Resultstack)
-                    .ECharBox.Text = SelbeLio.sChr(Resultstack)
-                    .ItemBox.Text = SelbeLio.sItem(Resultstack)
+                    .CatBox.Text = SelbeLio.sCat(Slot)
+                    .SizeBox.Text = SelbeLio.sSize(Slot)
+                    .ECharBox.Text = SelbeLio.sChr(Slot)
+                    .ItemBox.Text = SelbeLio.sItem(Slot)
                 Case CBox_Cat_Keep
-                    SelbeLio.sCat(Resultstack) = .CatBox.Text
+                    SelbeLio.sCat(Slot) = .CatBox.Text
                 Case CBox_Size_Keep
-                    SelbeLio.sSize(Resultstack) = .SizeBox.Text
+                    SelbeLio.sSize(Slot) = .SizeBox.Text
                 Case CBox_Chr_Keep
-                    SelbeLio.sChr(Resultstack) = .ECharBox.Text
+                    SelbeLio.sChr(Slot) = .ECharBox.Text
             End Select
             ' After a user change, the cached lists of the rebuilt boxes are emptied so the loop
             ' below refills them. The part-name list is always emptied.
             Select Case KeepCode
                 Case CBox_All_Clear
                 Case Else
-                    If KeepCode <> CBox_Cat_Keep Then sCatItem(Resultstack) = ""
-                    If KeepCode <> CBox_Size_Keep Then sSizeItem(Resultstack) = ""
-                    If KeepCode <> CBox_Chr_Keep Then sChrItem(Resultstack) = ""
-                    sItemname(Resultstack) = ""
+                    If KeepCode <> CBox_Cat_Keep Then sCatItem(Slot) = ""
+                    If KeepCode <> CBox_Size_Keep Then sSizeItem(Slot) = ""
+                    If KeepCode <> CBox_Chr_Keep Then sChrItem(Slot) = ""
+                    sItemname(Slot) = ""
             End Select
 
             If .CatBox.Text = "(ALL)" Then
@@ -799,7 +798,7 @@ Public Class ThisProg_e
             ' copied. If a cache exists, the lists are rebuilt from it.
             If KeepCode = CBox_All_Clear Then
                 ConFirm = True
-                If sItemname(Resultstack) = "" Then
+                If sItemname(Slot) = "" Then
                     If .oPartsBox.Text.Substring(0, 1) = "C" Then
                         sCat = CatItem_C
                         sSize = SizeItem_C
@@ -836,41 +835,41 @@ Public Class ThisProg_e
                     ' commas. Sizes and characteristics are cached as display text and converted
                     ' back to sortable codes when read.
                     For i = 0 To UBound(sCat)
-                        sCatItem(Resultstack) += sCat(i) & ","
+                        sCatItem(Slot) += sCat(i) & ","
                     Next i
                     For i = 0 To UBound(sSize)
-                        sSizeItem(Resultstack) += CaseSizeToSize(sSize(i)) & ","
+                        sSizeItem(Slot) += CaseSizeToSize(sSize(i)) & ","
                     Next i
                     For i = 0 To UBound(sChr)
                         If .oPartsBox.Text.Substring(0, 1) = "C" Then
-                            sChrItem(Resultstack) += ChrToStrChr(sChr(i), "Capacitor") & ","
+                            sChrItem(Slot) += ChrToStrChr(sChr(i), "Capacitor") & ","
                         Else
                             If .KindBox.SelectedIndex = 0 Then
-                                sChrItem(Resultstack) += ChrToStrChr(sChr(i), "Inductor") & ","
+                                sChrItem(Slot) += ChrToStrChr(sChr(i), "Inductor") & ","
                             Else
-                                sChrItem(Resultstack) += ChrToStrChr(sChr(i), "FerriteBeads") & ","
+                                sChrItem(Slot) += ChrToStrChr(sChr(i), "FerriteBeads") & ","
                             End If
                         End If
                     Next i
                     For i = 0 To UBound(sItem)
-                        sItemname(Resultstack) += sItem(i) & ","
+                        sItemname(Slot) += sItem(i) & ","
                     Next i
 
                     ' Drop the trailing comma.
-                    sCatItem(Resultstack) = sCatItem(Resultstack).Substring(0, Len(sCatItem(Resultstack)) - 1)
-                    sSizeItem(Resultstack) = sSizeItem(Resultstack).Substring(0, Len(sSizeItem(Resultstack)) - 1)
-                    sChrItem(Resultstack) = sChrItem(Resultstack).Substring(0, Len(sChrItem(Resultstack)) - 1)
-                    sItemname(Resultstack) = sItemname(Resultstack).Substring(0, Len(sItemname(Resultstack)) - 1)
-                    sMaxCatWidth(Resultstack) = MaxCatWidth
-                    sMaxSizeWidth(Resultstack) = MaxSizeWidth
-                    sMaxChrWidth(Resultstack) = MaxChrWidth
-                    sMaxItemWidth(Resultstack) = MaxItemWidth
+                    sCatItem(Slot) = sCatItem(Slot).Substring(0, Len(sCatItem(Slot)) - 1)
+                    sSizeItem(Slot) = sSizeItem(Slot).Substring(0, Len(sSizeItem(Slot)) - 1)
+                    sChrItem(Slot) = sChrItem(Slot).Substring(0, Len(sChrItem(Slot)) - 1)
+                    sItemname(Slot) = sItemname(Slot).Substring(0, Len(sItemname(Slot)) - 1)
+                    sMaxCatWidth(Slot) = MaxCatWidth
+                    sMaxSizeWidth(Slot) = MaxSizeWidth
+                    sMaxChrWidth(Slot) = MaxChrWidth
+                    sMaxItemWidth(Slot) = MaxItemWidth
 
                 Else
-                    sCat = Split(sCatItem(Resultstack), ",")
-                    Dim sSizeTmp() As String = Split(sSizeItem(Resultstack), ",")
-                    Dim sChrTmp() As String = Split(sChrItem(Resultstack), ",")
-                    sItem = Split(sItemname(Resultstack), ",")
+                    sCat = Split(sCatItem(Slot), ",")
+                    Dim sSizeTmp() As String = Split(sSizeItem(Slot), ",")
+                    Dim sChrTmp() As String = Split(sChrItem(Slot), ",")
+                    sItem = Split(sItemname(Slot), ",")
                     ReDim sSize(UBound(sSizeTmp))
                     ReDim sChr(UBound(sChrTmp))
                     For i = 0 To UBound(sSize)
@@ -879,10 +878,10 @@ Public Class ThisProg_e
                     For i = 0 To UBound(sChr)
                         sChr(i) = StrChrToChr(sChrTmp(i))
                     Next
-                    MaxCatWidth = sMaxCatWidth(Resultstack)
-                    MaxSizeWidth = sMaxSizeWidth(Resultstack)
-                    MaxChrWidth = sMaxChrWidth(Resultstack)
-                    MaxItemWidth = sMaxItemWidth(Resultstack)
+                    MaxCatWidth = sMaxCatWidth(Slot)
+                    MaxSizeWidth = sMaxSizeWidth(Slot)
+                    MaxChrWidth = sMaxChrWidth(Slot)
+                    MaxItemWidth = sMaxItemWidth(Slot)
                 End If
 
             Else
@@ -898,9 +897,7 @@ Public Class ThisProg_e
                         strCls = ClsTable.ProdName(ILTable.ClsCode(i) - 1)
                         With ILTable
                             If OldDB Then
-                                ' oPartsTag is always True, so inside the old-database branch this
-                                ' line always runs.
-                                If OldDB = oPartsTag Then strCase = Format(.CaseSize(i), "00000")
+                                strCase = Format(.CaseSize(i), "00000")
                             Else
                                 strCase = Format(.SizeL(i), "00000") & Format(.SizeW(i), "00000")
                             End If
@@ -921,9 +918,9 @@ Public Class ThisProg_e
                                 If sTmp(1, 0) <> "" Then ReDim Preserve sTmp(1, UBound(sTmp, 2) + 1)
                                 sTmp(0, UBound(sTmp, 2)) = nCls
                                 sTmp(1, UBound(sTmp, 2)) = strCls
-                                Lenstack = TextRenderer.MeasureText(strCls, .CatBox.Font).Width
-                                If Lenstack > MaxCatWidth Then
-                                    MaxCatWidth = Lenstack
+                                TextWidth = TextRenderer.MeasureText(strCls, .CatBox.Font).Width
+                                If TextWidth > MaxCatWidth Then
+                                    MaxCatWidth = TextWidth
                                 End If
                             End If
                         End If
@@ -934,13 +931,13 @@ Public Class ThisProg_e
                                 If strCase = CaseSizeToSize(sSize(j)) Then Exit For
                             Next j
                             If j = UBound(sSize) + 1 Then
-                                ' Slot 0 is reused while it still holds its initial 0.
+                                ' Element 0 is reused while it still holds its initial 0.
                                 If sSize(0) <> 0 Then ReDim Preserve sSize(UBound(sSize) + 1)
                                 sSize(UBound(sSize)) = SizeToCaseSize(strCase, OldDB)
-                                sSizeItem(Resultstack) += strCase & ","
-                                Lenstack = TextRenderer.MeasureText(strCase, .SizeBox.Font).Width
-                                If Lenstack > MaxSizeWidth Then
-                                    MaxSizeWidth = Lenstack
+                                sSizeItem(Slot) += strCase & ","
+                                TextWidth = TextRenderer.MeasureText(strCase, .SizeBox.Font).Width
+                                If TextWidth > MaxSizeWidth Then
+                                    MaxSizeWidth = TextWidth
                                 End If
                             End If
                         End If
@@ -953,10 +950,10 @@ Public Class ThisProg_e
                             If j = UBound(sChr) + 1 Then
                                 If sChr(0) <> 0 Then ReDim Preserve sChr(UBound(sChr) + 1)
                                 sChr(UBound(sChr)) = StrChrToChr(strChr)
-                                sChrItem(Resultstack) += strChr & ","
-                                Lenstack = TextRenderer.MeasureText(strChr, .ECharBox.Font).Width
-                                If Lenstack > MaxChrWidth Then
-                                    MaxChrWidth = Lenstack
+                                sChrItem(Slot) += strChr & ","
+                                TextWidth = TextRenderer.MeasureText(strChr, .ECharBox.Font).Width
+                                If TextWidth > MaxChrWidth Then
+                                    MaxChrWidth = TextWidth
                                 End If
                             End If
                         End If
@@ -967,13 +964,13 @@ Public Class ThisProg_e
                            AndAlso (.ECharBox.Text = strChr Or .ECharBox.Text = "(ALL)") Then
                             If sItem(0) <> "" Then ReDim Preserve sItem(UBound(sItem) + 1)
                             sItem(UBound(sItem)) = ILTable.Itemname(i)
-                            sItemname(Resultstack) += ILTable.Itemname(i) & ","
+                            sItemname(Slot) += ILTable.Itemname(i) & ","
                             ' ConFirm records that the current part is still in the filtered list.
                             ' Otherwise the first listed part is selected at the end.
                             If .ItemBox.Text = ILTable.Itemname(i) Then ConFirm = True
-                            Lenstack = TextRenderer.MeasureText(ILTable.Itemname(i), .ItemBox.Font).Width
-                            If Lenstack > MaxItemWidth Then
-                                MaxItemWidth = Lenstack
+                            TextWidth = TextRenderer.MeasureText(ILTable.Itemname(i), .ItemBox.Font).Width
+                            If TextWidth > MaxItemWidth Then
+                                MaxItemWidth = TextWidth
                             End If
                         End If
                     End If
@@ -986,21 +983,21 @@ Public Class ThisProg_e
                     ReDim sCat(UBound(sTmp, 2))
                     For i = 0 To UBound(sCat)
                         sCat(i) = sTmp(1, i)
-                        sCatItem(Resultstack) += sCat(i) & ","
+                        sCatItem(Slot) += sCat(i) & ","
                     Next i
-                    sCatItem(Resultstack) = sCatItem(Resultstack).Substring(0, Len(sCatItem(Resultstack)) - 1)
+                    sCatItem(Slot) = sCatItem(Slot).Substring(0, Len(sCatItem(Slot)) - 1)
                 End If
                 If KeepCode <> CBox_Size_Keep Then
-                    sSizeItem(Resultstack) = sSizeItem(Resultstack).Substring(0, Len(sSizeItem(Resultstack)) - 1)
+                    sSizeItem(Slot) = sSizeItem(Slot).Substring(0, Len(sSizeItem(Slot)) - 1)
                 End If
                 If KeepCode <> CBox_Chr_Keep Then
-                    sChrItem(Resultstack) = sChrItem(Resultstack).Substring(0, Len(sChrItem(Resultstack)) - 1)
+                    sChrItem(Slot) = sChrItem(Slot).Substring(0, Len(sChrItem(Slot)) - 1)
                 End If
-                sItemname(Resultstack) = sItemname(Resultstack).Substring(0, Len(sItemname(Resultstack)) - 1)
-                sMaxCatWidth(Resultstack) = MaxCatWidth
-                sMaxSizeWidth(Resultstack) = MaxSizeWidth
-                sMaxChrWidth(Resultstack) = MaxChrWidth
-                sMaxItemWidth(Resultstack) = MaxItemWidth
+                sItemname(Slot) = sItemname(Slot).Substring(0, Len(sItemname(Slot)) - 1)
+                sMaxCatWidth(Slot) = MaxCatWidth
+                sMaxSizeWidth(Slot) = MaxSizeWidth
+                sMaxChrWidth(Slot) = MaxChrWidth
+                sMaxItemWidth(Slot) = MaxItemWidth
             End If
 
             If KeepCode <> CBox_Cat_Keep Then
@@ -1061,38 +1058,38 @@ Public Class ThisProg_e
     End Sub
 
     Public Shared Sub ChangeSelectedItem()
-        Dim ResultStack As Integer
-        Dim PartStack As Integer
+        Dim Slot As Integer
+        Dim nShift As Integer
 
         CBoxTextEventFlag = False
 
         With SelbeLio
             If .TButton.Checked Then
-                ResultStack = .oPartsBox.SelectedIndex * 2 + .KindBox.SelectedIndex
+                Slot = .oPartsBox.SelectedIndex * 2 + .KindBox.SelectedIndex
             ElseIf .PIButton.Checked Then
-                ResultStack = 5 + .oPartsBox.SelectedIndex + .KindBox.SelectedIndex
+                Slot = 5 + .oPartsBox.SelectedIndex + .KindBox.SelectedIndex
             Else
-                ResultStack = 9 + .oPartsBox.SelectedIndex * 2 + .KindBox.SelectedIndex
+                Slot = 9 + .oPartsBox.SelectedIndex * 2 + .KindBox.SelectedIndex
             End If
 
             ' Records the chosen part for this slot. For positions with two kinds, it also records
             ' which slot is now in use, because InitMainDisp and the copy buttons read T1, T2, T3
             ' and PI1. Slots 4, 5, 6 and 11 have a single kind and need no tracker.
-            sItem(ResultStack) = .ItemBox.Text
-            If ResultStack = 0 Or ResultStack = 1 Then T1 = ResultStack
-            If ResultStack = 2 Or ResultStack = 3 Then T2 = ResultStack
-            If ResultStack = 7 Or ResultStack = 8 Then PI1 = ResultStack
-            If ResultStack = 9 Or ResultStack = 10 Then T3 = ResultStack
+            sItem(Slot) = .ItemBox.Text
+            If Slot = 0 Or Slot = 1 Then T1 = Slot
+            If Slot = 2 Or Slot = 3 Then T2 = Slot
+            If Slot = 7 Or Slot = 8 Then PI1 = Slot
+            If Slot = 9 Or Slot = 10 Then T3 = Slot
 
             ' Position 1 is unused in L type, so the box index is shifted by one, as in
             ' ChangeoParts.
             If .LButton.Checked Then
-                PartStack = 1
+                nShift = 1
             Else
-                PartStack = 0
+                nShift = 0
             End If
 
-            Select Case .oPartsBox.SelectedIndex + PartStack
+            Select Case .oPartsBox.SelectedIndex + nShift
                 Case 0
                     Dim G1 As Graphics = .Item1G.CreateGraphics
                     ChangeLabelText(.Item1Name, .ItemBox.Text)
@@ -1552,7 +1549,7 @@ Public Class ThisProg_e
     Public Shared Sub GetImpGraphData(ByRef Gp As GDraw_e.GraphParameters, ByVal Itemname As String)
         Dim Spara As Touchstone_File_Library.TSData
         Dim Zdata As Math_Function_Library.Complex
-        Dim xmax As Double, ymax As Double, ymin As Double, Lmin As Double, Lmax As Double
+        Dim Zmax As Double, ymax As Double, ymin As Double, Lmin As Double, fRes As Double
         Dim i As Integer, n As Integer
         ' Itemname must be present in ILTable; i is the first matching row.
         For i = 0 To UBound(ILTable.Itemname)
@@ -1582,12 +1579,12 @@ Public Class ThisProg_e
         End If
 
         'Assignment Graph Data
-        xmax = 0.0
-        ' xmax is the largest |Z| and ymin the smallest real part, both taken only from samples at
-        ' or above 1 MHz to match the 1 MHz clamp on the x axis. Lmax starts far above any
+        Zmax = 0.0
+        ' Zmax is the largest |Z| and ymin the smallest real part, both taken only from samples at
+        ' or above 1 MHz to match the 1 MHz clamp on the x axis. fRes starts far above any
         ' frequency, so if no sign change is found the label mode falls to 5.
         ymin = 1.0E+100
-        Lmax = 1.0E+100
+        fRes = 1.0E+100
         For i = n To Spara.NumPoints - 1
             Gp.Dat(0).x(i - n) = Spara.FreqArray(i)
             Gp.Dat(1).x(i - n) = Spara.FreqArray(i)
@@ -1601,27 +1598,27 @@ Public Class ThisProg_e
             If UBound(Gp.Dat) = 2 Then
                 Gp.Dat(2).y(i - n) = Math_Function_Library.Complex.Imaginary(Zdata)
             End If
-            If Gp.Dat(0).x(i - n) >= 1.0 And Gp.Dat(0).y(i - n) > xmax Then
-                xmax = Gp.Dat(0).y(i - n)
+            If Gp.Dat(0).x(i - n) >= 1.0 And Gp.Dat(0).y(i - n) > Zmax Then
+                Zmax = Gp.Dat(0).y(i - n)
             End If
             If Gp.Dat(0).x(i - n) >= 1.0 And Gp.Dat(1).y(i - n) < ymin Then
                 ymin = Gp.Dat(1).y(i - n)
             End If
-            ' Capacitor layout only. Lmax ends as the frequency of the last sample where Im(S11)
+            ' Capacitor layout only. fRes ends as the frequency of the last sample where Im(S11)
             ' changes sign or touches zero relative to the previous sample.
             If UBound(Gp.Dat) = 1 And i > n Then
                 If Math_Function_Library.Complex.Imaginary(Spara.DataArray(i - 1, 1, 1)) * Math_Function_Library.Complex.Imaginary(Spara.DataArray(i, 1, 1)) <= 0.0 Then
-                    Lmax = Spara.FreqArray(i)
+                    fRes = Spara.FreqArray(i)
                 End If
             End If
         Next
         Gp.gTitle = Itemname
         If UBound(Gp.Dat) = 2 Then
-            ' The linear-scale top is the two leading digits of xmax plus one, raised to the next
-            ' multiple of 5. xmax = 437 gives 44, then 45, times 10, so 450 Ohm with 90 Ohm
-            ' divisions. xmax = 449 gives 500.
-            ymax = Int(xmax * 10.0 ^ (1 - Int(Math.Log10(xmax)))) + 1
-            ymax = (ymax + 5 - ymax Mod 5) * (10.0 ^ (Int(Math.Log10(xmax)) - 1))
+            ' The linear-scale top is the two leading digits of Zmax plus one, raised to the next
+            ' multiple of 5. Zmax = 437 gives 44, then 45, times 10, so 450 Ohm with 90 Ohm
+            ' divisions. Zmax = 449 gives 500.
+            ymax = Int(Zmax * 10.0 ^ (1 - Int(Math.Log10(Zmax)))) + 1
+            ymax = (ymax + 5 - ymax Mod 5) * (10.0 ^ (Int(Math.Log10(Zmax)) - 1))
             Gp.xMin = Gp.Dat(0).x(0)
             If Gp.xMin < 1 Then Gp.xMin = 1
             Gp.xMax = Gp.Dat(0).x(UBound(Gp.Dat(0).x))
@@ -1650,10 +1647,10 @@ Public Class ThisProg_e
                 Gp.Labelmode = 0
             End If
         Else
-            ' Log-scale limits are the decade above xmax and the decade at or below ymin. xmax =
+            ' Log-scale limits are the decade above Zmax and the decade at or below ymin. Zmax =
             ' 437 gives 1000. ymin = 0.023 gives 0.01, because Int rounds the negative logarithm
             ' -1.64 down to -2.
-            ymax = 10.0 ^ (Int(Math.Log10(xmax) + 1))
+            ymax = 10.0 ^ (Int(Math.Log10(Zmax) + 1))
             Lmin = 10.0 ^ (Int(Math.Log10(ymin)))
             Gp.xMin = Gp.Dat(0).x(0)
             If Gp.xMin < 1 Then Gp.xMin = 1
@@ -1678,11 +1675,11 @@ Public Class ThisProg_e
                 Next
             End If
             If SelbeLio.wLabel.Checked Then
-                ' The label mode comes from where Lmax falls on the log x axis, split at one
+                ' The label mode comes from where fRes falls on the log x axis, split at one
                 ' quarter and three quarters of the way across.
-                If Lmax < Gp.xMin ^ 0.75 * Gp.xMax ^ 0.25 Then
+                If fRes < Gp.xMin ^ 0.75 * Gp.xMax ^ 0.25 Then
                     Gp.Labelmode = 6
-                ElseIf Lmax >= Gp.xMin ^ 0.75 * Gp.xMax ^ 0.25 And Lmax < Gp.xMin ^ 0.25 * Gp.xMax ^ 0.75 Then
+                ElseIf fRes >= Gp.xMin ^ 0.75 * Gp.xMax ^ 0.25 And fRes < Gp.xMin ^ 0.25 * Gp.xMax ^ 0.75 Then
                     Gp.Labelmode = 4
                 Else
                     Gp.Labelmode = 5
@@ -1698,7 +1695,7 @@ Public Class ThisProg_e
     Public Shared Function GetAttGraphData() As Boolean
         Dim Spara1, Spara2, Spara3 As Touchstone_File_Library.TSData
         Dim a01, a02, a03, a04, a05, a06 As ElectricCalc_Library.Spara
-        Dim freqmin, freqmax, freq, ys, R1, R2, L, xmin As Double
+        Dim freqmin, freqmax, freq, ys, R1, R2, yFloor, xmin As Double
         Dim n0L, n01, n02, n As Integer
         Dim i As Integer
         With SelbeLio
@@ -1913,13 +1910,13 @@ Public Class ThisProg_e
         ' -63.2 floors to -64, then -64 - 5 + 4 = -65. ys = -7.3 becomes -73, then -75, scaled
         ' back to -7.5. A value that is already whole, such as -60, is first stepped to -61, so it
         ' also gives -65.
-        L = ys * 10 ^ (1 - Int(Math.Log10(Math.Abs(ys))))
-        If L = Int(L) Then
-            L = Int(L) - 1
+        yFloor = ys * 10 ^ (1 - Int(Math.Log10(Math.Abs(ys))))
+        If yFloor = Int(yFloor) Then
+            yFloor = Int(yFloor) - 1
         Else
-            L = Int(L)
+            yFloor = Int(yFloor)
         End If
-        L = (L - 5 + Math.Abs(L) Mod 5) * (10 ^ (Int(Math.Log10(Math.Abs(ys))) - 1))
+        yFloor = (yFloor - 5 + Math.Abs(yFloor) Mod 5) * (10 ^ (Int(Math.Log10(Math.Abs(ys))) - 1))
         If SelbeLio.LButton.Checked Then
             ' Chr(10) puts each part on its own title line.
             AttGp.gTitle = SelbeLio.Item2Label.Text & " : " & SelbeLio.Item2Name.Text & Chr(10) & SelbeLio.Item3Label.Text & " : " & SelbeLio.Item3Name.Text
@@ -1929,10 +1926,10 @@ Public Class ThisProg_e
         AttGp.xMin = AttGp.Dat(0).x(0)
         AttGp.xMax = AttGp.Dat(0).x(UBound(AttGp.Dat(0).x))
         AttGp.xLog = True
-        AttGp.yMin = L
+        AttGp.yMin = yFloor
         AttGp.yMax = 0
-        ' Five equal divisions from L up to 0 dB.
-        AttGp.yDiv = Math.Abs(L) / 5
+        ' Five equal divisions from yFloor up to 0 dB.
+        AttGp.yDiv = Math.Abs(yFloor) / 5
         AttGp.yLog = False
         If SelbeLio.wLabel.Checked Then
             ' The label mode follows where the deepest point falls on the log frequency axis,
@@ -2113,7 +2110,6 @@ Public Class ThisProg_e
             Next
             sw.Close()
         End If
-        Return
     End Sub
 
     Public Shared Sub SaveAttData()
@@ -2158,7 +2154,6 @@ Public Class ThisProg_e
             Next
             sw.Close()
         End If
-        Return
     End Sub
 
     Public Shared Sub CopyImage(ByVal PicBox As PictureBox, ByVal Gp As GDraw_e.GraphParameters)
