@@ -710,52 +710,52 @@ Public Class Spice_File_Library
     Public Shared Function SCalcSubckt(EQDat As EQData, Freq As Double) As Spara
         Dim t As SparaArray
         Dim TParts() As String
-        Dim NNN() As Integer
+        Dim ElemPorts() As Integer
         Dim CP As Complex  '// Complex元デバイスのZ算出
         Dim MutualLine As Long
-        Dim MutualName As String
+        Dim PortName As String
         Dim S As Spara
         Dim Sp2 As Spara
         Dim ZZ(,,,) As Complex
-        Dim NodeN(,) As String
-        Dim NPN() As Long
-        Dim TNNNNN As Long
-        Dim NNNN As Integer
+        Dim sNode(,) As String
+        Dim sNumNode() As Long
+        Dim NumTParts As Long
+        Dim MaxElemPorts As Integer
         Dim i, j, k, m As Long
-        Dim NN(EQDat.NumNode2 - 1) As String
-        Dim Tp(EQDat.NumNode2 - 1) As Integer
+        Dim NodeName(EQDat.NumNode2 - 1) As String
+        Dim NodeUses(EQDat.NumNode2 - 1) As Integer
         Dim Check As Boolean
-        Dim TNN As Long = -1
+        Dim LastNode As Long = -1
         For i = 0 To EQDat.NumParts
             For j = 0 To EQDat.NumNode(i) - 1
                 Check = False
-                If TNN >= 0 Then
-                    For m = 0 To TNN
-                        If EQDat.Node(i, j) = NN(m) Then
-                            Tp(m) += 1
+                If LastNode >= 0 Then
+                    For m = 0 To LastNode
+                        If EQDat.Node(i, j) = NodeName(m) Then
+                            NodeUses(m) += 1
                             Check = True
                         End If
                     Next m
                 End If
 
                 If Check = False Then
-                    TNN += 1
-                    NN(TNN) = EQDat.Node(i, j)
-                    Tp(TNN) += 1
+                    LastNode += 1
+                    NodeName(LastNode) = EQDat.Node(i, j)
+                    NodeUses(LastNode) += 1
                 End If
             Next j
         Next i
 
-        Dim MaxP As Integer = 0
-        Dim PPNum As Long = 0
-        For i = 0 To TNN
-            ' Tp counts how many rows use each node, including the ports row. A node used more
-            ' than twice becomes a junction element.
-            If Tp(i) > 2 Then
-                PPNum += 1
+        Dim MaxUses As Integer = 0
+        Dim NumJunction As Long = 0
+        For i = 0 To LastNode
+            ' NodeUses counts how many rows use each node, including the ports row. A node used
+            ' more than twice becomes a junction element.
+            If NodeUses(i) > 2 Then
+                NumJunction += 1
             End If
-            If Tp(i) > MaxP Then
-                MaxP = Tp(i)
+            If NodeUses(i) > MaxUses Then
+                MaxUses = NodeUses(i)
             End If
         Next i
 
@@ -767,8 +767,8 @@ Public Class Spice_File_Library
 
         MutualParts(0) = 0
 
-        TNNNNN = 0
-        NNNN = 0
+        NumTParts = 0
+        MaxElemPorts = 0
         Dim NumMP As Long = 0
         Dim NumMutual As Long = 0
         Dim ZP(,) As Double
@@ -805,15 +805,15 @@ Public Class Spice_File_Library
                         ReDim Preserve MutualParts(NumMutual)
                         MutualParts(NumMutual) = NumMP
 
-                        TNNNNN += 1
-                        ReDim Preserve TParts(TNNNNN)
-                        ReDim Preserve NNN(TNNNNN)
-                        ReDim Preserve t.sSpara(TNNNNN)
-                        TParts(TNNNNN) = "-"
+                        NumTParts += 1
+                        ReDim Preserve TParts(NumTParts)
+                        ReDim Preserve ElemPorts(NumTParts)
+                        ReDim Preserve t.sSpara(NumTParts)
+                        TParts(NumTParts) = "-"
 
                         ' A coupled group of n inductors is one element with 2n ports, the
                         ' inductor occupying ports 2k-1 and 2k.
-                        NNN(TNNNNN) = 2 * (MutualParts(NumMutual) - MutualParts(NumMutual - 1))
+                        ElemPorts(NumTParts) = 2 * (MutualParts(NumMutual) - MutualParts(NumMutual - 1))
 
                         ReDim Preserve MParsValue(NumMP)
                         '			//K部品値代入
@@ -839,14 +839,14 @@ Public Class Spice_File_Library
 
             If Strings.Left(EQDat.Parts(i), 1) = "R" Or Strings.Left(EQDat.Parts(i), 1) = "C" Or (Strings.Left(EQDat.Parts(i), 1) = "L" And Tmp2 = False) Then
 
-                TNNNNN += 1
-                ReDim Preserve TParts(TNNNNN)
-                ReDim Preserve NNN(TNNNNN)
-                ReDim Preserve t.sSpara(TNNNNN)
-                TParts(TNNNNN) = EQDat.Parts(i)
+                NumTParts += 1
+                ReDim Preserve TParts(NumTParts)
+                ReDim Preserve ElemPorts(NumTParts)
+                ReDim Preserve t.sSpara(NumTParts)
+                TParts(NumTParts) = EQDat.Parts(i)
 
-                NNN(TNNNNN) = 2
-                ReDim t.sSpara(TNNNNN).S(2, 2)
+                ElemPorts(NumTParts) = 2
+                ReDim t.sSpara(NumTParts).S(2, 2)
 
                 '            //Cplex S Matrix値
 
@@ -860,7 +860,7 @@ Public Class Spice_File_Library
 
                 End Select
 
-                With t.sSpara(TNNNNN)
+                With t.sSpara(NumTParts)
                     .S(1, 1) = CP
                     ' A series impedance CP between 50 Ω ports gives S11 = CP/(CP+100) and S21 =
                     ' 100/(CP+100). For example, CP = 100 Ω gives 0.5 for both.
@@ -876,18 +876,18 @@ Public Class Spice_File_Library
             End If
 
             ' Nothing is placed yet while the first parts are K lines.
-            If TNNNNN > 0 AndAlso NNN(TNNNNN) > NNNN Then
+            If NumTParts > 0 AndAlso ElemPorts(NumTParts) > MaxElemPorts Then
 
-                NNNN = NNN(TNNNNN)
+                MaxElemPorts = ElemPorts(NumTParts)
 
             End If
         Next
 
         MutualNo = 1
-        For j = 1 To TNNNNN
+        For j = 1 To NumTParts
             ' Entries with more than two ports are exactly the coupled groups, and MutualNo
             ' follows them in TParts order.
-            If (NNN(j) > 2) Then
+            If (ElemPorts(j) > 2) Then
                 '            //i=MutualParts(k) ~ MutualParts(k+1)-1のSPARA作成
                 ReDim ZP(MutualParts(MutualNo), MutualParts(MutualNo))
                 For k = MutualParts(MutualNo - 1) + 1 To MutualParts(MutualNo)
@@ -982,41 +982,41 @@ Public Class Spice_File_Library
         Next
 
 
-        ReDim Preserve NNN(TNNNNN + PPNum)
-        ReDim Preserve t.sSpara(TNNNNN + PPNum)
-        ReDim NPN(TNNNNN + PPNum)
+        ReDim Preserve ElemPorts(NumTParts + NumJunction)
+        ReDim Preserve t.sSpara(NumTParts + NumJunction)
+        ReDim sNumNode(NumTParts + NumJunction)
 
-        ' NodeN is made wide enough for the ports, the largest junction and the largest element.
-        If (EQDat.NumNode(0) > MaxP And EQDat.NumNode(0) > NNNN) Then
-            ReDim NodeN(TNNNNN + PPNum, EQDat.NumNode(0) - 1)
+        ' sNode is made wide enough for the ports, the largest junction and the largest element.
+        If (EQDat.NumNode(0) > MaxUses And EQDat.NumNode(0) > MaxElemPorts) Then
+            ReDim sNode(NumTParts + NumJunction, EQDat.NumNode(0) - 1)
 
         Else
-            If (MaxP > NNNN) Then
-                ReDim NodeN(TNNNNN + PPNum, MaxP - 1)
+            If (MaxUses > MaxElemPorts) Then
+                ReDim sNode(NumTParts + NumJunction, MaxUses - 1)
             Else
-                ReDim NodeN(TNNNNN + PPNum, NNNN - 1)
+                ReDim sNode(NumTParts + NumJunction, MaxElemPorts - 1)
 
             End If
         End If
 
         '//入力インピーダンス部の作成
-        NPN(0) = EQDat.NumNode(0)
+        sNumNode(0) = EQDat.NumNode(0)
         For i = 0 To EQDat.NumNode(0) - 1
-            NodeN(0, i) = EQDat.Node(0, i)
+            sNode(0, i) = EQDat.Node(0, i)
         Next
 
         MutualNo = 1
-        For j = 1 To (TNNNNN)
+        For j = 1 To (NumTParts)
 
             If TParts(j) = "-" Then
                 '        	//此処 Sp(,)の大きさを与える
-                NPN(j) = 2 * (MutualParts(MutualNo) - MutualParts(MutualNo - 1))
+                sNumNode(j) = 2 * (MutualParts(MutualNo) - MutualParts(MutualNo - 1))
                 For k = 1 To (MutualParts(MutualNo) - MutualParts(MutualNo - 1))
                     For m = 1 To EQDat.NumParts
 
                         If TmpMPars(MutualParts(MutualNo - 1) + k) = EQDat.Parts(m) Then
-                            NodeN(j, 2 * k - 2) = EQDat.Node(m, 0)
-                            NodeN(j, 2 * k - 1) = EQDat.Node(m, 1)
+                            sNode(j, 2 * k - 2) = EQDat.Node(m, 0)
+                            sNode(j, 2 * k - 1) = EQDat.Node(m, 1)
 
                         End If
                     Next m
@@ -1025,46 +1025,46 @@ Public Class Spice_File_Library
                 MutualNo += 1
 
             Else
-                NPN(j) = 2
+                sNumNode(j) = 2
                 For k = 1 To EQDat.NumParts
                     If TParts(j) = EQDat.Parts(k) Then
-                        NodeN(j, 0) = EQDat.Node(k, 0)
-                        NodeN(j, 1) = EQDat.Node(k, 1)
+                        sNode(j, 0) = EQDat.Node(k, 0)
+                        sNode(j, 1) = EQDat.Node(k, 1)
                     End If
                 Next k
             End If
         Next
 
-        NumElem = TNNNNN
-        For j = 0 To TNN
-            If Tp(j) > 2 Then
+        NumElem = NumTParts
+        For j = 0 To LastNode
+            If NodeUses(j) > 2 Then
 
                 '        	//この部品が新しいもの？ AB or CD
-                TNNNNN += 1
-                ReDim Preserve TParts(TNNNNN)
+                NumTParts += 1
+                ReDim Preserve TParts(NumTParts)
 
-                TParts(TNNNNN) = "-"
-                NNN(TNNNNN) = Tp(j)
+                TParts(NumTParts) = "-"
+                ElemPorts(NumTParts) = NodeUses(j)
 
-                NPN(TNNNNN) = Tp(j)
+                sNumNode(NumTParts) = NodeUses(j)
 
-                If (NNN(TNNNNN) > NNNN) Then
+                If (ElemPorts(NumTParts) > MaxElemPorts) Then
 
-                    NNNN = NNN(TNNNNN)
+                    MaxElemPorts = ElemPorts(NumTParts)
                 End If
 
                 '//速度アップのため、先に大きさを変更する
-                ReDim t.sSpara(TNNNNN).S(NNN(TNNNNN), NNN(TNNNNN))
-                For k = 1 To NNN(TNNNNN)
-                    For m = 1 To NNN(TNNNNN)
+                ReDim t.sSpara(NumTParts).S(ElemPorts(NumTParts), ElemPorts(NumTParts))
+                For k = 1 To ElemPorts(NumTParts)
+                    For m = 1 To ElemPorts(NumTParts)
 
                         If k = m Then
                             ' An ideal N-way junction has (2-N)/N on the diagonal and 2/N
                             ' elsewhere. For example, N = 3 gives -1/3 and 2/3, and N = 2 gives 0
                             ' and 1, a plain through connection.
-                            t.sSpara(TNNNNN).S(k, m) = Complex.Cplex((2 - NNN(TNNNNN)) / NNN(TNNNNN), 0)
+                            t.sSpara(NumTParts).S(k, m) = Complex.Cplex((2 - ElemPorts(NumTParts)) / ElemPorts(NumTParts), 0)
                         Else
-                            t.sSpara(TNNNNN).S(k, m) = Complex.Cplex(2.0 / NNN(TNNNNN), 0)
+                            t.sSpara(NumTParts).S(k, m) = Complex.Cplex(2.0 / ElemPorts(NumTParts), 0)
                         End If
                     Next
                 Next
@@ -1076,8 +1076,8 @@ Public Class Spice_File_Library
                 For k = 0 To NumElem
                     Tmp = False
 
-                    For Tp3 = 0 To NPN(k) - 1
-                        If NN(j) = NodeN(k, Tp3) Then
+                    For Tp3 = 0 To sNumNode(k) - 1
+                        If NodeName(j) = sNode(k, Tp3) Then
                             Tmp = True
 
                             Exit For
@@ -1088,19 +1088,19 @@ Public Class Spice_File_Library
 
                         Tmp = False
                         While (Tmp = False)
-                            MutualName = ""
+                            PortName = ""
                             Tmp = True
                             ' The junction's ports get fresh names of 4 to 10 random letters A to
                             ' Z. Each name is written both into the junction's list and over the
                             ' shared node in element k, so every link joins exactly two ports. The
                             ' retry loop repeats until no earlier row already uses the name.
                             For m = 1 To 4 + Int(Rnd() * 7)
-                                MutualName &= Chr(65 + Int(Rnd() * 26))
+                                PortName &= Chr(65 + Int(Rnd() * 26))
                             Next
                             '			//方法が間違っているかも
-                            For m = 0 To TNNNNN - 1
-                                For Tp4 = 0 To NPN(m) - 1
-                                    If MutualName = NodeN(m, Tp4) Then
+                            For m = 0 To NumTParts - 1
+                                For Tp4 = 0 To sNumNode(m) - 1
+                                    If PortName = sNode(m, Tp4) Then
                                         Tmp = False
                                     End If
                                 Next
@@ -1108,8 +1108,8 @@ Public Class Spice_File_Library
 
                         End While
 
-                        NodeN(TNNNNN, MutualLine) = MutualName
-                        NodeN(k, Tp3) = MutualName
+                        sNode(NumTParts, MutualLine) = PortName
+                        sNode(k, Tp3) = PortName
                         MutualLine += 1
 
                     End If
@@ -1121,52 +1121,52 @@ Public Class Spice_File_Library
         '//SPARA計算の終了
         '//Spara計算対象の検索
 
-        For i = 1 To TNNNNN
+        For i = 1 To NumTParts
             ' The last element found on the first port is where the combination starts.
-            For j = 0 To NPN(i) - 1
+            For j = 0 To sNumNode(i) - 1
                 '	//0値はインピーダンス入力値 で 入力値が見つかったら
-                If NodeN(0, 0) = NodeN(i, j) Then
+                If sNode(0, 0) = sNode(i, j) Then
 
                     MutualLine = i
                 End If
             Next j
         Next i
 
-        Dim NumNNN2 As Long = NPN(MutualLine)
-        Dim NNN2(NumNNN2 - 1) As String
-        ' NNN3(0) is unused, so its upper bound equals the number of elements used so far.
-        Dim NNN3(1) As Long
-        ReDim Sp2.S(NNN(MutualLine), NNN(MutualLine))
-        For i = 0 To NumNNN2 - 1
-            NNN2(i) = NodeN(MutualLine, i)
+        Dim uNumNode As Long = sNumNode(MutualLine)
+        Dim uNode(uNumNode - 1) As String
+        ' UsedParts(0) is unused, so its upper bound equals the number of elements used so far.
+        Dim UsedParts(1) As Long
+        ReDim Sp2.S(ElemPorts(MutualLine), ElemPorts(MutualLine))
+        For i = 0 To uNumNode - 1
+            uNode(i) = sNode(MutualLine, i)
         Next i
-        NNN3(1) = MutualLine
-        For i = 1 To NNN(MutualLine)
+        UsedParts(1) = MutualLine
+        For i = 1 To ElemPorts(MutualLine)
 
-            For j = 1 To NNN(MutualLine)
+            For j = 1 To ElemPorts(MutualLine)
                 Sp2.S(i, j) = t.sSpara(MutualLine).S(i, j)
             Next j
 
         Next i
 
         '//Spara計算
-        CalcSpara(t, Sp2, NNN2, NumNNN2, NNN3, NodeN, NPN, TNNNNN)
+        CalcSpara(t, Sp2, uNode, uNumNode, UsedParts, sNode, sNumNode, NumTParts)
         '//Spara計算終了
 
-        ReDim S.S(NPN(0), NPN(0))
+        ReDim S.S(sNumNode(0), sNumNode(0))
 
-        For i = 1 To NPN(0)
-            For j = 1 To NPN(0)
+        For i = 1 To sNumNode(0)
+            For j = 1 To sNumNode(0)
 
                 ' The result is reordered from the combined port order back into the ports order
                 ' of row 0.
-                For k = 1 To NPN(0)
-                    If NNN2(i - 1) = NodeN(0, k - 1) Then
+                For k = 1 To sNumNode(0)
+                    If uNode(i - 1) = sNode(0, k - 1) Then
                         Exit For
                     End If
                 Next
-                For m = 1 To NPN(0)
-                    If NNN2(j - 1) = NodeN(0, m - 1) Then
+                For m = 1 To sNumNode(0)
+                    If uNode(j - 1) = sNode(0, m - 1) Then
                         Exit For
                     End If
                 Next
