@@ -854,7 +854,7 @@ Public Class Touchstone_File_Library
         Dim sw As StreamWriter
         Dim i As Long
         Dim j, k As Integer
-        Dim ReadCart, ImagCart As Double
+        Dim RealCart, ImagCart As Double
         Dim Tb As String
 
         If TSDat.FreqType <> TS_HZ And TSDat.FreqType <> TS_KHZ And TSDat.FreqType <> TS_MHZ And TSDat.FreqType <> TS_GHZ Then
@@ -908,23 +908,23 @@ Public Class Touchstone_File_Library
                         If TSDat.NumPorts = 2 Then
                             ' Two-port elements go out transposed as (1,1),(2,1),(1,2),(2,2), the
                             ' column order the reader maps. Larger port counts go out row by row.
-                            ReadCart = ImReal(TSDat.DataArray(i, j, k))
+                            RealCart = ImReal(TSDat.DataArray(i, j, k))
                             ImagCart = Imaginary(TSDat.DataArray(i, j, k))
 
                         Else
-                            ReadCart = ImReal(TSDat.DataArray(i, k, j))
+                            RealCart = ImReal(TSDat.DataArray(i, k, j))
                             ImagCart = Imaginary(TSDat.DataArray(i, k, j))
 
                         End If
 
-                        If ReadCart = 0 Then
+                        If RealCart = 0 Then
                             sw.Write(Space(12) & "0")
-                        ElseIf ReadCart > 0 Then
+                        ElseIf RealCart > 0 Then
                             ' Positive values get an extra space so they line up with negative
                             ' ones carrying a minus sign.
-                            sw.Write("  " & Format(ReadCart, "0.000000000"))
+                            sw.Write("  " & Format(RealCart, "0.000000000"))
                         Else
-                            sw.Write(" " & Format(ReadCart, "0.000000000"))
+                            sw.Write(" " & Format(RealCart, "0.000000000"))
 
                         End If
                         'end of real part
