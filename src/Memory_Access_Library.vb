@@ -4,9 +4,9 @@ Public Class Memory_Access_Library
     Public Const M_END_OF_MEMORY As Byte = 2
 
     Public Shared Function M_tab_space_omit(ByRef DataBlock() As Byte, ByRef DataPointer As Long) As Boolean
-        Dim cashDP As Long
+        Dim startDP As Long
         Dim i As Boolean
-        cashDP = DataPointer
+        startDP = DataPointer
         i = True
         While i = True
             If DataBlock(DataPointer) <> Asc(vbTab) And DataBlock(DataPointer) <> Asc(" ") Then
@@ -17,13 +17,13 @@ Public Class Memory_Access_Library
                 DataPointer = DataPointer + 1
             End If
         End While
-        If cashDP = DataPointer Then M_tab_space_omit = False Else M_tab_space_omit = True
+        If startDP = DataPointer Then M_tab_space_omit = False Else M_tab_space_omit = True
     End Function
     
     Public Shared Function M_tab_space_comma_return_omit(ByRef DataBlock() As Byte, ByRef DataPointer As Long) As Boolean
-        Dim cashDP As Long
+        Dim startDP As Long
         Dim i As Boolean
-        cashDP = DataPointer
+        startDP = DataPointer
         i = True
         While i = True
             If DataBlock(DataPointer) <> Asc(vbTab) And DataBlock(DataPointer) <> Asc(vbLf) And DataBlock(DataPointer) <> Asc(vbCr) And DataBlock(DataPointer) <> Asc(" ") And DataBlock(DataPointer) <> Asc(",") Then
@@ -34,7 +34,7 @@ Public Class Memory_Access_Library
                 DataPointer = DataPointer + 1
             End If
         End While
-        If cashDP = DataPointer Then M_tab_space_comma_return_omit = False Else M_tab_space_comma_return_omit = True
+        If startDP = DataPointer Then M_tab_space_comma_return_omit = False Else M_tab_space_comma_return_omit = True
     End Function
 
     Public Shared Function M_read_character(ByRef DataBlock() As Byte, ByRef DataPointer As Long) As String
@@ -62,9 +62,9 @@ Public Class Memory_Access_Library
 
     Public Shared Function M_not_numericalcode_omit(ByRef DataBlock() As Byte, ByRef DataPointer As Long)
 
-        Dim cashDP As Long
+        Dim startDP As Long
         Dim i As Boolean
-        cashDP = DataPointer
+        startDP = DataPointer
         i = True
         While i = True
 
@@ -82,15 +82,15 @@ Public Class Memory_Access_Library
                 DataPointer = DataPointer + 1
             End If
         End While
-        If cashDP = DataPointer Then M_not_numericalcode_omit = False Else M_not_numericalcode_omit = True
+        If startDP = DataPointer Then M_not_numericalcode_omit = False Else M_not_numericalcode_omit = True
     End Function
 
     Public Shared Function M_not_numericalcode_omit2(ByRef commentstr As String, ByRef DataBlock() As Byte, ByRef DataPointer As Long) As Byte
 
-        Dim cashDP As Long
+        Dim startDP As Long
         Dim pointer1 As Long
         Dim i As Boolean
-        cashDP = DataPointer
+        startDP = DataPointer
         i = True
         While i = True
 
@@ -117,7 +117,7 @@ Public Class Memory_Access_Library
             M_not_numericalcode_omit2 = M_END_OF_MEMORY
         Else
             pointer1 = DataPointer
-            DataPointer = cashDP
+            DataPointer = startDP
             M_string_seek_in_line(commentstr, DataBlock, DataPointer)
             If pointer1 > DataPointer Then
                 M_next_line(DataBlock, DataPointer)
