@@ -354,9 +354,9 @@ Public Class ThisProg_e
         Dim Spara As Touchstone_File_Library.TSData
         Dim Cmt2 As String
         Dim Node2 As String
-        Dim opos As String, n0 As Integer
+        Dim FreqComment As String, n0 As Integer
         Dim i As Integer
-        opos = "! Freq[MHz].  S11 Real    S11 Imag      S21 Real    S21 Imag      S12 Real    S12 Imag      S22 Real    S22 Imag"
+        FreqComment = "! Freq[MHz].  S11 Real    S11 Imag      S21 Real    S21 Imag      S12 Real    S12 Imag      S22 Real    S22 Imag"
         ' Itemname must be present in ILTable; i is its row.
         For i = 0 To UBound(ILTable.Itemname)
             If ILTable.Itemname(i) = Itemname Then Exit For
@@ -400,7 +400,7 @@ Public Class ThisProg_e
             ' Product and bias texts are chosen by ProdCode - 1, so ProdCode must be 1, 2 or 3.
             ' Each "&&" in the description starts a new comment line.
             Cmt2 = Cmt2 & "! Product Description (link to Parts Catalog)" & vbCrLf & "! https://catalog.example/parts/detail?pn=" & ILTable.Itemname(i) & "&u=M" & vbCrLf & "!" & vbCrLf & "! Products Name : " & {"Multilayer Ceramic Capacitors", "Inductors", "Ferrite Bead Inductors"}(ILTable.ProdCode(i) - 1) & vbCrLf & "!" & vbCrLf & "! Characteristics :" & vbCrLf & "!     " & Replace(ILTable.IDTable(i).Description, "&&", vbCrLf & "!     ") & vbCrLf & "!     (Conditions: Temperature = 25 [degC] , DC Bias " & {"Voltage", "Current", "Current"}(ILTable.ProdCode(i) - 1) & " = 0 [" & {"V", "A", "A"}(ILTable.ProdCode(i) - 1) & "])" & vbCrLf & "!" & vbCrLf & "! External Node Assignments :" & vbCrLf & "!" & vbCrLf & "!  1  " & Node2 & "  2" & vbCrLf & "!" & vbCrLf & "! GND o---------o GND" & vbCrLf & "!" & vbCrLf & "!--------------------------------------------------------------------------------------------------------" & vbCrLf & "! Frequency Range : " & Format(Spara.FreqArray(n0), "#0.#####") & "MHz  -  " & Spara.FreqArray(Spara.NumPoints - 1) & "MHz   [ " & Spara.NumPoints & " STEP ]" & vbCrLf
-            Touchstone_File_Library.TS_WriteData(Spara, wDialog.FileName, Cmt2, opos, True, True)
+            Touchstone_File_Library.TS_WriteData(Spara, wDialog.FileName, Cmt2, FreqComment, True, True)
         End If
     End Sub
 
