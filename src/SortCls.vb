@@ -42,10 +42,8 @@ Public Class SortCls
         If A.Length = 0 Then Return True
 
         If L = 2 Then
-            ' Only the first element decides the type; numbers are accepted from VariantType.Short
-            ' through vbDouble, and Long, Byte and Decimal. The other elements are compared as they
-            ' are.
-            If (VarType(A(0)) < VariantType.Short Or VarType(A(0)) > vbDouble) And VarType(A(0)) <> vbString And VarType(A(0)) <> vbLong And VarType(A(0)) <> vbByte And VarType(A(0)) <> vbDecimal Then
+            ' Only the first element decides the type. The other elements are compared as they are.
+            If Not IsSortable(A(0)) Then
                 '最初のデータが数字でない場合はエラー
                 BubbleSort = False
                 Exit Function
@@ -78,7 +76,7 @@ Public Class SortCls
         Else
             ' For a 2-D array the type is taken from A(0, 0), and the array is sorted in place
             ' without a copy.
-            If (VarType(A(0, 0)) < VariantType.Short Or VarType(A(0, 0)) > vbDouble) And VarType(A(0, 0)) <> vbString And VarType(A(0, 0)) <> vbLong And VarType(A(0, 0)) <> vbByte And VarType(A(0, 0)) <> vbDecimal Then
+            If Not IsSortable(A(0, 0)) Then
                 BubbleSort = False
                 Exit Function
             End If
@@ -134,7 +132,7 @@ Public Class SortCls
         If A.Length = 0 Then Return True
 
         If L = 2 Then
-            If (VarType(A(0)) < VariantType.Short Or VarType(A(0)) > vbDouble) And VarType(A(0)) <> vbString And VarType(A(0)) <> vbLong And VarType(A(0)) <> vbByte And VarType(A(0)) <> vbDecimal Then
+            If Not IsSortable(A(0)) Then
                 '最初のデータが数字でない場合はエラー
                 QuickSort = False
                 Exit Function
@@ -164,7 +162,7 @@ Public Class SortCls
                 Next
             End If
         Else
-            If (VarType(A(0, 0)) < VariantType.Short Or VarType(A(0, 0)) > vbDouble) And VarType(A(0, 0)) <> vbString And VarType(A(0, 0)) <> vbLong And VarType(A(0, 0)) <> vbByte And VarType(A(0, 0)) <> vbDecimal Then
+            If Not IsSortable(A(0, 0)) Then
                 QuickSort = False
                 Exit Function
             End If
@@ -185,6 +183,14 @@ Public Class SortCls
 
         QuickSort = True
 
+    End Function
+
+    ''' <summary>
+    ''' True for the element types both sorts accept: a string, or a number from VariantType.Short
+    ''' through vbDouble, Long, Byte or Decimal.
+    ''' </summary>
+    Private Shared Function IsSortable(ByVal V As Object) As Boolean
+        Return (VarType(V) >= VariantType.Short And VarType(V) <= vbDouble) Or VarType(V) = vbString Or VarType(V) = vbLong Or VarType(V) = vbByte Or VarType(V) = vbDecimal
     End Function
 
     ''' <summary>
